@@ -133,33 +133,33 @@ Imports C1.C1Excel
         ' 999.
         Select Case sDefId
             Case "9020009"
-                o = New ReportConverter9020009
+                o = New XlsBreakdownImporter
             Case "9082191"
                 o = New XlsReportImporter
             Case "9170001"
-                o = New ReportConverter9170001
+                o = New XlsWorkbookImporter
             Case "9270009"
-                o = New ReportConverter9270009
+                o = New EstimateSheetImporter
             Case "9271401"
-                o = New ReportConverter9271401
+                o = New ExcelReportImporter
             Case "9271402"
-                o = New ReportConverter9271402
+                o = New ExcelReportReader
             Case "9271403"
-                o = New ReportConverter9271403
+                o = New WorkbookMdbConverter
             Case "9271404"
-                o = New ReportConverter9271404
+                o = New ExcelReportImporter2
             Case "9271405"
-                o = New ReportConverter9271405
+                o = New XlsReportImporter2
             Case "9330001"
-                o = New ReportConverter9330001
+                o = New XlsImporter
             Case "9400001"
-                o = New ReportConverter9400001
+                o = New XlsToMdbConverter
             Case "9440001"
-                o = New ReportConverter9440001
+                o = New EstimateSheetImporter2
             Case "9440002"
-                o = New ReportConverter9440002
+                o = New BreakdownSheetImporter
             Case "9990001"
-                o = New ReportConverter9990001
+                o = New MainCostSheetImporter
             Case Else
                 ShowError()
                 lRes = 999
@@ -384,8 +384,8 @@ Imports C1.C1Excel
         Dim sTmpNo As String = ""
         ' Row 0 holds each report's name. Row 1 holds two parts split by a comma, placed before
         ' and after the report number; "," leaves both parts empty.
-        ReDim sDocumentName(1, genumReport.eMax - 1)
-        For e = genumReport.eInfo To genumReport.eMax - 1
+        ReDim sDocumentName(1, genumReport.eEnd - 1)
+        For e = genumReport.eInfo To genumReport.eEnd - 1
             Select Case e
                 Case genumReport.eInfo
                     sTmp = "情報"

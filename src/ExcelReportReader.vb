@@ -3,6 +3,13 @@
 '****************************************************************
 Public Class ExcelReportReader
 
+    ' Column positions of this layout's row array.
+    Private Enum genumCol
+        eMusi = 18
+        eUnit = 26
+        eUtiwakeKu3 = 39
+    End Enum
+
 '****  エクセルファイル変換用クラス  ******************************************
 '****************************************************************************
 '**  エクセルファイル変換用クラス: ExcelReportReader

@@ -13,7 +13,10 @@ Friend Module ModuleProc
         Return ThatsNull(Chr(112)) '「p」⇒Integer 112 String "p"
     End Function
 
+    ' Shows the current error. The error is left for the caller to clear.
     Friend Sub ShowError()
+        MsgBox("エラーが発生しました。" & vbCrLf & vbCrLf & Err.Number & vbTab & Err.Description,
+               MsgBoxStyle.OkOnly, "エラーメッセージ")
     End Sub
 
     Friend Function GetLongP() As String

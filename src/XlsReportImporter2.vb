@@ -4,6 +4,20 @@ Option Explicit On
 Imports C1.C1Excel
 Public Class XlsReportImporter2
 
+    ' Column positions of this layout's row array (the name goes to eNameKou + level).
+    Private Enum genumCol
+        eMusi = 18
+        eNameKou = 20
+        eNumber = 23
+        eName = 24
+        eRemark = 25
+        eUnit = 26
+        eUtiwakeNo = 33
+        eDaikaNo = 33
+        ePdfDataType = 34
+        eKoujiKousyu = 35
+    End Enum
+
     Public Sub GetFileNames(ByRef sFileNames() As String)
 
         On Error Resume Next

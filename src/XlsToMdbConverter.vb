@@ -1,5 +1,18 @@
 Public Class XlsToMdbConverter
 
+    ' Column positions of this layout's row array (the indent columns are eUnit-4 to eUnit).
+    Private Enum genumCol
+        eMusi = 18
+        eUnit = 24
+        eKoushu = 25
+        eCode = 26
+        eGentanka = 27
+        eNo = 33
+        eLevel = 34
+        eMisc = 35
+        eNullCol9 = 39
+    End Enum
+
 #Region "モジュール作成情報"
     '	プロジェクト: 2005
     ' 機能    　: 複数のシート間で入力データを連動する機能
