@@ -41,8 +41,8 @@ Friend Class FormDefOpen
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
         On Error Resume Next
-        ' Closing from the title bar counts as Cancel.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        ' Closing from the title bar counts as Cancel. Mono reports a close by OK as UserClosing too.
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
             mbCancel = True
             Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If

@@ -13,20 +13,18 @@ Namespace C1.Win.C1FlexGrid
     Public Class C1FlexGrid
         Inherits Control
         Implements ISupportInitialize
-
         Private Const CheckSize As Integer = 13
         Private Const NodeIndent As Integer = 12
-
         Private ReadOnly mVScroll As New VScrollBar
         Private mRow As Integer = -1, mCol As Integer = -1, mMouseCol As Integer = -1
         Private mScrollY As Integer, mScrolling As Boolean
-        Private mUpdating As Integer
-        Private mInLayout As Boolean
+        Private mUpdating As Integer, mInLayout As Boolean
+        Private mArea As Rectangle, mFixBottom As Integer
+        Private mYs() As Integer, mXs() As Integer, mWs() As Integer   ' see Arrange
 
         Public Event AfterEdit As RowColEventHandler
         Public Event AfterRowColChange As RangeEventHandler
         Public Event RowColChange As EventHandler
-
         Public Sub New()
             Rows = New RowCollection(Me)
             Cols = New ColumnCollection(Me)
@@ -37,6 +35,8 @@ Namespace C1.Win.C1FlexGrid
             mVScroll.Visible = False
             AddHandler mVScroll.ValueChanged, AddressOf ScrollMoved
             Controls.Add(mVScroll)
+            AddHandler GotFocus, Sub() Invalidate()     ' the highlight may depend on focus
+            AddHandler LostFocus, Sub() Invalidate()
             Cols.Count = 1
             Rows.Count = 1
         End Sub
@@ -45,7 +45,7 @@ Namespace C1.Win.C1FlexGrid
         Public ReadOnly Property Cols As ColumnCollection
         Public ReadOnly Property Styles As CellStyleCollection
         Public ReadOnly Property Tree As New GridTree
-        ''' <summary>The row under the mouse at its last move or press; -1 for none.</summary>
+        ''' <summary>The row under the mouse at its last press; -1 for none.</summary>
         Public ReadOnly Property MouseRow As Integer = -1
         ''' <summary>When set, a click on a checkbox cell toggles the checkbox.</summary>
         Public Property AllowEditing As Boolean = True
@@ -67,7 +67,6 @@ Namespace C1.Win.C1FlexGrid
         Public Property BorderStyle As Util.BaseControls.BorderStyleEnum = Util.BaseControls.BorderStyleEnum.Fixed3D
         ''' <summary>Kept as given; the stand-in reads no styles from it.</summary>
         Public Property StyleInfo As String = ""
-
         ''' <summary>The nodes of all rows that have IsNode set, top to bottom.</summary>
         Public ReadOnly Property Nodes() As Node()
             Get
@@ -113,7 +112,6 @@ Namespace C1.Win.C1FlexGrid
                 Changed()
             End Set
         End Property
-
         ' The data of cell (row, col); Nothing when it holds nothing yet and create is False.
         Friend Function Cell(ByVal row As Integer, ByVal col As Integer, ByVal create As Boolean) As CellData
             If row < 0 OrElse row >= Rows.Count Then Throw New ArgumentOutOfRangeException("row")
@@ -126,7 +124,6 @@ Namespace C1.Win.C1FlexGrid
             End If
             Return cd
         End Function
-
         Public Function GetCellRange(ByVal row As Integer, ByVal col As Integer) As CellRange
             Return GetCellRange(row, col, row, col)
         End Function
@@ -134,17 +131,14 @@ Namespace C1.Win.C1FlexGrid
             Cell(r1, c1, False) : Cell(r2, c2, False)   ' checks the bounds
             Return New CellRange(Me, r1, c1, r2, c2)
         End Function
-
         Public Function GetCellCheck(ByVal row As Integer, ByVal col As Integer) As CheckEnum
             Dim cd As CellData = Cell(row, col, False)
             Return If(cd Is Nothing, CheckEnum.None, cd.Check)
         End Function
-
         Public Sub SetCellImage(ByVal row As Integer, ByVal col As Integer, ByVal newImage As Image)
             Cell(row, col, True).Image = newImage
             Changed()
         End Sub
-
         ' The style a cell is drawn with: its own attributes over the column's alignment over Normal
         ' (or Fixed for header cells).
         Friend Function DisplayStyle(ByVal row As Integer, ByVal col As Integer) As CellStyle
@@ -156,11 +150,7 @@ Namespace C1.Win.C1FlexGrid
             If cd IsNot Nothing AndAlso cd.Style IsNot Nothing Then cd.Style.CopyTo(st)
             Return st
         End Function
-
-        ''' <summary>
-        ''' First row from rowStart whose text in col equals strFind (fullMatch) or starts with it;
-        ''' fixed rows are searched too. -1 when none.
-        ''' </summary>
+        ''' <summary>First row from rowStart (fixed rows too) whose text in col equals strFind (fullMatch) or starts with it; -1 if none.</summary>
         Public Function FindRow(ByVal strFind As String, ByVal rowStart As Integer, ByVal col As Integer,
                                 ByVal caseSensitive As Boolean, ByVal fullMatch As Boolean, ByVal wrap As Boolean) As Integer
             Dim cmp As StringComparison = If(caseSensitive, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
@@ -178,7 +168,6 @@ Namespace C1.Win.C1FlexGrid
             Next
             Return -1
         End Function
-
         ''' <summary>Inserts a row at index (Tab separates the cells of item) and returns it.</summary>
         Public Function AddItem(ByVal item As String, ByVal index As Integer) As Row
             Dim r As New Row(Rows)
@@ -208,12 +197,10 @@ Namespace C1.Win.C1FlexGrid
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             EndUpdate()
         End Sub
-
         ''' <summary>Always fails: the stand-in has no cell editor.</summary>
         Public Function StartEditing() As Boolean
             Throw New NotSupportedException("The FlexGrid stand-in has no cell editor.")
         End Function
-
         Friend Sub Changed()
             If mUpdating = 0 Then Invalidate()
         End Sub
@@ -225,7 +212,6 @@ Namespace C1.Win.C1FlexGrid
             If mCol >= Cols.Count Then mCol = Cols.Count - 1
             Changed()
         End Sub
-
         Public Sub AutoSizeCol(ByVal col As Integer)
             AutoSizeCols(col, col, 0)
         End Sub
@@ -252,17 +238,14 @@ Namespace C1.Win.C1FlexGrid
 
         ''' <summary>Scrolls so that row is in view (the grid scrolls only up and down).</summary>
         Public Sub ShowCell(ByVal row As Integer, ByVal col As Integer)
-            Dim ys() As Integer = Nothing, xs() As Integer = Nothing, ws() As Integer = Nothing
-            GetPositions(ys, xs, ws)
-            If row < Rows.Fixed OrElse row >= Rows.Count OrElse ys(row) = Integer.MinValue Then Return
-            Dim top As Integer = FixedBottom(), bottom As Integer = ContentRect().Bottom
-            If ys(row) < top Then
-                SetScroll(mScrollY - (top - ys(row)))
-            ElseIf ys(row) + Rows(row).Height > bottom Then
-                SetScroll(mScrollY + (ys(row) + Rows(row).Height - bottom))
+            Arrange()
+            If row < Rows.Fixed OrElse row >= Rows.Count OrElse mYs(row) = Integer.MinValue Then Return
+            If mYs(row) < mFixBottom Then
+                SetScroll(mScrollY - (mFixBottom - mYs(row)))
+            ElseIf mYs(row) + Rows(row).Height > mArea.Bottom Then
+                SetScroll(mScrollY + (mYs(row) + Rows(row).Height - mArea.Bottom))
             End If
         End Sub
-
         Private Function EdgeWidth() As Integer
             Select Case BorderStyle
                 Case Util.BaseControls.BorderStyleEnum.None : Return 0
@@ -270,23 +253,11 @@ Namespace C1.Win.C1FlexGrid
                 Case Else : Return 1
             End Select
         End Function
-        ' The area for cells: inside the border, left of the scroll bar.
-        Private Function ContentRect() As Rectangle
-            Dim e As Integer = EdgeWidth()
-            Dim w As Integer = ClientSize.Width - 2 * e - If(mScrolling, mVScroll.Width, 0)
-            Return New Rectangle(e, e, Math.Max(0, w), Math.Max(0, ClientSize.Height - 2 * e))
-        End Function
-        ' Bottom of the fixed (header) rows.
-        Private Function FixedBottom() As Integer
-            Dim y As Integer = ContentRect().Top
-            For r As Integer = 0 To Math.Min(Rows.Fixed, Rows.Count) - 1
-                If Rows(r).Visible Then y += Rows(r).Height
-            Next
-            Return y
-        End Function
-
-        ' Shows the vertical scroll bar when the rows need it and keeps the position in range.
-        Private Sub EnsureLayout()
+        ' Lays the grid out: shows the vertical scroll bar when the rows need it, keeps the scroll
+        ' position in range, and records the area for cells, the bottom of the header rows, the top
+        ' of every row (Integer.MinValue when hidden) and the left and width of every column (width
+        ' 0 when hidden) in client pixels, with ExtendLastCol applied.
+        Private Sub Arrange()
             If mInLayout Then Return
             mInLayout = True
             Try
@@ -295,7 +266,7 @@ Namespace C1.Win.C1FlexGrid
                     If Not Rows(r).Visible Then Continue For
                     If r < Rows.Fixed Then fixH += Rows(r).Height Else scrH += Rows(r).Height
                 Next
-                Dim e As Integer = EdgeWidth(), viewH As Integer = ClientSize.Height - 2 * e
+                Dim e As Integer = EdgeWidth(), viewH As Integer = Math.Max(0, ClientSize.Height - 2 * e)
                 mScrolling = (ScrollBars And ScrollBars.Vertical) <> 0 AndAlso fixH + scrH > viewH
                 mVScroll.Visible = mScrolling
                 If mScrolling Then
@@ -306,6 +277,23 @@ Namespace C1.Win.C1FlexGrid
                 End If
                 SetScroll(mVScroll.Value)
                 mScrollY = mVScroll.Value
+                mArea = New Rectangle(e, e, Math.Max(0, ClientSize.Width - 2 * e - If(mScrolling, mVScroll.Width, 0)), viewH)
+                mFixBottom = Math.Min(mArea.Top + fixH, mArea.Bottom)
+                ReDim mYs(Rows.Count), mXs(Cols.Count), mWs(Cols.Count)
+                Dim y As Integer = mArea.Top
+                For r As Integer = 0 To Rows.Count - 1
+                    If r = Rows.Fixed Then y -= mScrollY
+                    mYs(r) = If(Rows(r).Visible, y, Integer.MinValue)
+                    If Rows(r).Visible Then y += Rows(r).Height
+                Next
+                Dim x As Integer = mArea.Left, last As Integer = -1
+                For c As Integer = 0 To Cols.Count - 1
+                    mXs(c) = x
+                    mWs(c) = If(Cols(c).Visible, Math.Max(0, Cols(c).Width), 0)
+                    x += mWs(c)
+                    If mWs(c) > 0 Then last = c
+                Next
+                If ExtendLastCol AndAlso last >= 0 AndAlso x < mArea.Right Then mWs(last) += mArea.Right - x
             Finally
                 mInLayout = False
             End Try
@@ -321,28 +309,6 @@ Namespace C1.Win.C1FlexGrid
             Invalidate()
         End Sub
 
-        ' Top of every row (Integer.MinValue when hidden) and left and width of every column
-        ' (width 0 when hidden) in client pixels, scrolled, with ExtendLastCol applied.
-        Private Sub GetPositions(ByRef ys() As Integer, ByRef xs() As Integer, ByRef ws() As Integer)
-            EnsureLayout()
-            Dim a As Rectangle = ContentRect()
-            ReDim ys(Rows.Count), xs(Cols.Count), ws(Cols.Count)
-            Dim y As Integer = a.Top
-            For r As Integer = 0 To Rows.Count - 1
-                If r = Rows.Fixed Then y -= mScrollY
-                ys(r) = If(Rows(r).Visible, y, Integer.MinValue)
-                If Rows(r).Visible Then y += Rows(r).Height
-            Next
-            Dim x As Integer = a.Left, last As Integer = -1
-            For c As Integer = 0 To Cols.Count - 1
-                xs(c) = x
-                ws(c) = If(Cols(c).Visible, Math.Max(0, Cols(c).Width), 0)
-                x += ws(c)
-                If ws(c) > 0 Then last = c
-            Next
-            If ExtendLastCol AndAlso last >= 0 AndAlso x < a.Right Then ws(last) += a.Right - x
-        End Sub
-
         ' Moves the current cell and raises RowColChange and AfterRowColChange when it changes.
         ' A row without a column gets the first scrollable column.
         Private Sub SetCursor(ByVal row As Integer, ByVal col As Integer)
@@ -355,26 +321,19 @@ Namespace C1.Win.C1FlexGrid
             RaiseEvent RowColChange(Me, EventArgs.Empty)
             RaiseEvent AfterRowColChange(Me, New RangeEventArgs(oldRange, New CellRange(Me, row, col, row, col)))
         End Sub
-
         ' The cell at client point (x, y); -1 where there is none. Header rows cover the rows
         ' scrolled under them.
         Private Sub HitTest(ByVal x As Integer, ByVal y As Integer, ByRef row As Integer, ByRef col As Integer)
-            Dim ys() As Integer = Nothing, xs() As Integer = Nothing, ws() As Integer = Nothing
-            GetPositions(ys, xs, ws)
+            Arrange()
             row = -1 : col = -1
-            If Not ContentRect().Contains(x, y) Then Return
-            Dim fr As Integer = Math.Min(Rows.Fixed, Rows.Count), inHeader As Boolean = y < FixedBottom()
+            If Not mArea.Contains(x, y) Then Return
+            Dim fr As Integer = Math.Min(Rows.Fixed, Rows.Count), inHeader As Boolean = y < mFixBottom
             For r As Integer = If(inHeader, 0, fr) To If(inHeader, fr, Rows.Count) - 1
-                If ys(r) <> Integer.MinValue AndAlso y >= ys(r) AndAlso y < ys(r) + Rows(r).Height Then row = r : Exit For
+                If mYs(r) <> Integer.MinValue AndAlso y >= mYs(r) AndAlso y < mYs(r) + Rows(r).Height Then row = r : Exit For
             Next
             For c As Integer = 0 To Cols.Count - 1
-                If ws(c) > 0 AndAlso x >= xs(c) AndAlso x < xs(c) + ws(c) Then col = c : Exit For
+                If mWs(c) > 0 AndAlso x >= mXs(c) AndAlso x < mXs(c) + mWs(c) Then col = c : Exit For
             Next
-        End Sub
-
-        Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
-            HitTest(e.X, e.Y, _MouseRow, mMouseCol)
-            MyBase.OnMouseMove(e)
         End Sub
         ' A left press on a data row selects the cell; with AllowEditing it then toggles the cell's
         ' checkbox and raises AfterEdit.
@@ -395,37 +354,22 @@ Namespace C1.Win.C1FlexGrid
             MyBase.OnMouseDown(e)
         End Sub
         Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
-            EnsureLayout()
+            Arrange()
             SetScroll(mScrollY - Math.Sign(e.Delta) * 3 * Rows.DefaultSize)
             MyBase.OnMouseWheel(e)
-        End Sub
-        Protected Overrides Sub OnResize(ByVal e As EventArgs)
-            MyBase.OnResize(e)
-            Changed()
-        End Sub
-        Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
-            MyBase.OnGotFocus(e)
-            Invalidate()
-        End Sub
-        Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
-            MyBase.OnLostFocus(e)
-            Invalidate()
         End Sub
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             Dim g As Graphics = e.Graphics
-            Dim ys() As Integer = Nothing, xs() As Integer = Nothing, ws() As Integer = Nothing
-            GetPositions(ys, xs, ws)
-            Dim a As Rectangle = ContentRect()
+            Arrange()
             g.Clear(SystemColors.Control)
             Using b As New SolidBrush(SystemColors.AppWorkspace)
-                g.FillRectangle(b, a)
+                g.FillRectangle(b, mArea)
             End Using
-            Dim fixBottom As Integer = Math.Min(FixedBottom(), a.Bottom)
             Dim fr As Integer = Math.Min(Rows.Fixed, Rows.Count)
             ' Scrolling rows first, then the header rows over them.
-            DrawBlock(g, ys, xs, ws, fr, Rows.Count - 1, Rectangle.FromLTRB(a.Left, fixBottom, a.Right, a.Bottom))
-            DrawBlock(g, ys, xs, ws, 0, fr - 1, Rectangle.FromLTRB(a.Left, a.Top, a.Right, fixBottom))
+            DrawBlock(g, fr, Rows.Count - 1, Rectangle.FromLTRB(mArea.Left, mFixBottom, mArea.Right, mArea.Bottom))
+            DrawBlock(g, 0, fr - 1, Rectangle.FromLTRB(mArea.Left, mArea.Top, mArea.Right, mFixBottom))
             Select Case BorderStyle
                 Case Util.BaseControls.BorderStyleEnum.Fixed3D
                     ControlPaint.DrawBorder3D(g, ClientRectangle, Border3DStyle.Sunken)
@@ -434,27 +378,25 @@ Namespace C1.Win.C1FlexGrid
             End Select
             MyBase.OnPaint(e)
         End Sub
-
         ' Paints rows r0..r1 inside clip. In a row with AllowMerging, a cell's text runs on over the
         ' empty cells to its right.
-        Private Sub DrawBlock(ByVal g As Graphics, ByVal ys() As Integer, ByVal xs() As Integer, ByVal ws() As Integer,
-                              ByVal r0 As Integer, ByVal r1 As Integer, ByVal clip As Rectangle)
+        Private Sub DrawBlock(ByVal g As Graphics, ByVal r0 As Integer, ByVal r1 As Integer, ByVal clip As Rectangle)
             If clip.Width <= 0 OrElse clip.Height <= 0 OrElse r1 < r0 Then Return
             g.SetClip(clip)
             For r As Integer = r0 To r1
-                If ys(r) = Integer.MinValue Then Continue For
+                If mYs(r) = Integer.MinValue Then Continue For
                 Dim h As Integer = Rows(r).Height
-                If ys(r) >= clip.Bottom Then Exit For
-                If ys(r) + h <= clip.Top Then Continue For
+                If mYs(r) >= clip.Bottom Then Exit For
+                If mYs(r) + h <= clip.Top Then Continue For
                 Dim c As Integer = 0
                 Do While c < Cols.Count
-                    If ws(c) <= 0 Then c += 1 : Continue Do
-                    Dim rc As New Rectangle(xs(c), ys(r), ws(c), h)
+                    If mWs(c) <= 0 Then c += 1 : Continue Do
+                    Dim rc As New Rectangle(mXs(c), mYs(r), mWs(c), h)
                     Dim last As Integer = c
                     If AllowMerging <> AllowMergingEnum.None AndAlso Rows(r).AllowMerging AndAlso Not IsEmptyCell(r, c) Then
                         Do While last < Cols.Count - 1 AndAlso IsEmptyCell(r, last + 1)
                             last += 1
-                            If ws(last) > 0 Then rc.Width = xs(last) + ws(last) - rc.X
+                            If mWs(last) > 0 Then rc.Width = mXs(last) + mWs(last) - rc.X
                         Loop
                     End If
                     PaintCell(g, r, c, rc)
@@ -463,7 +405,6 @@ Namespace C1.Win.C1FlexGrid
             Next
             g.ResetClip()
         End Sub
-
         Private Function IsEmptyCell(ByVal row As Integer, ByVal col As Integer) As Boolean
             Dim cd As CellData = Cell(row, col, False)
             Return cd Is Nothing OrElse (CStr(If(cd.Value, "")) = "" AndAlso Not HasCheck(cd.Check) AndAlso cd.Image Is Nothing)
@@ -512,9 +453,8 @@ Namespace C1.Win.C1FlexGrid
                 Dim align As Integer = st.ImageAlign
                 If HasCheck(cd.Check) Then
                     Dim box As Rectangle = AlignBox(area, CheckSize, CheckSize, align)
-                    Dim state As ButtonState = If(cd.Check = CheckEnum.Unchecked, ButtonState.Normal, ButtonState.Checked)
-                    If cd.Check = CheckEnum.Grayed Then state = state Or ButtonState.Inactive
-                    ControlPaint.DrawCheckBox(g, box, state Or ButtonState.Flat)
+                    ControlPaint.DrawCheckBox(g, box, If(cd.Check = CheckEnum.Checked, ButtonState.Checked, ButtonState.Normal) Or ButtonState.Flat)
+                    If cd.Check = CheckEnum.Grayed Then g.FillRectangle(SystemBrushes.ControlDark, Rectangle.Inflate(box, -3, -3))
                     If align \ 3 = 0 Then area = Rectangle.FromLTRB(box.Right + 3, area.Top, area.Right, area.Bottom)
                 End If
                 If cd.Image IsNot Nothing Then

@@ -20,37 +20,17 @@ Namespace C1.Win.C1FlexGrid
         CenterTop = 3 : CenterCenter = 4 : CenterBottom = 5
         RightTop = 6 : RightCenter = 7 : RightBottom = 8
     End Enum
-    Public Enum TextEffectEnum
-        Flat = 0 : Raised = 1 : Inset = 2
-    End Enum
+    Public Enum TextEffectEnum : Flat = 0 : Raised = 1 : Inset = 2 : End Enum
     ' Checked is 1 and Unchecked 2, as FormCheckMultipleBook's comments rely on.
-    Public Enum CheckEnum
-        None = 0 : Checked = 1 : Unchecked = 2 : Grayed = 3
-    End Enum
-    <Flags()> Public Enum SortFlags
-        None = 0 : Ascending = 1 : Descending = 2
-    End Enum
-    Public Enum AllowMergingEnum
-        None = 0 : Free = 1
-    End Enum
-    Public Enum AllowResizingEnum
-        None = 0 : Columns = 1 : Rows = 2 : Both = 3
-    End Enum
-    Public Enum AllowSortingEnum
-        None = 0 : Free = 1
-    End Enum
-    Public Enum FocusRectEnum
-        None = 0 : Light = 1
-    End Enum
-    Public Enum HighLightEnum
-        Never = 0 : Always = 1 : WithFocus = 2
-    End Enum
-    Public Enum SelectionModeEnum
-        [Default] = 0 : Cell = 1 : Row = 2
-    End Enum
-    <Flags()> Public Enum TreeStyleFlags
-        None = 0 : Simple = 1 : SimpleLeaf = 2
-    End Enum
+    Public Enum CheckEnum : None = 0 : Checked = 1 : Unchecked = 2 : Grayed = 3 : End Enum
+    <Flags()> Public Enum SortFlags : None = 0 : Ascending = 1 : Descending = 2 : End Enum
+    Public Enum AllowMergingEnum : None = 0 : Free = 1 : End Enum
+    Public Enum AllowResizingEnum : None = 0 : Columns = 1 : Rows = 2 : Both = 3 : End Enum
+    Public Enum AllowSortingEnum : None = 0 : Free = 1 : End Enum
+    Public Enum FocusRectEnum : None = 0 : Light = 1 : End Enum
+    Public Enum HighLightEnum : Never = 0 : Always = 1 : WithFocus = 2 : End Enum
+    Public Enum SelectionModeEnum : [Default] = 0 : Cell = 1 : Row = 2 : End Enum
+    <Flags()> Public Enum TreeStyleFlags : None = 0 : Simple = 1 : SimpleLeaf = 2 : End Enum
 
     Public Delegate Sub RowColEventHandler(ByVal sender As Object, ByVal e As RowColEventArgs)
     Public Delegate Sub RangeEventHandler(ByVal sender As Object, ByVal e As RangeEventArgs)
@@ -90,17 +70,13 @@ Namespace C1.Win.C1FlexGrid
         End Sub
     End Class
 
-    ''' <summary>
-    ''' A set of optional cell attributes. An attribute not set here comes from Parent, and at the
-    ''' root from the defaults. A style handed out for a block of cells passes every change on to
-    ''' the styles of those cells (Targets).
-    ''' </summary>
+    ' Optional cell attributes: one not set here comes from Parent, at the root from the defaults.
+    ' A style handed out for a block of cells passes every change on to its cells' styles (Targets).
     Public Class CellStyle
         Private ReadOnly mValues As New Dictionary(Of String, Object)
         Friend Parent As CellStyle
         Friend Grid As C1FlexGrid
         Friend Targets As List(Of CellStyle)
-
         Friend Sub New(ByVal owner As C1FlexGrid, ByVal parentStyle As CellStyle)
             Grid = owner : Parent = parentStyle
         End Sub
@@ -127,11 +103,7 @@ Namespace C1.Win.C1FlexGrid
         End Sub
         Private Sub SetValue(ByVal name As String, ByVal value As Object)
             mValues(name) = value
-            If Targets IsNot Nothing Then
-                For Each t As CellStyle In Targets
-                    t.SetRaw(name, value)
-                Next
-            End If
+            If Targets IsNot Nothing Then Targets.ForEach(Sub(t) t.SetRaw(name, value))
             If Grid IsNot Nothing Then Grid.Changed()
         End Sub
 
@@ -206,14 +178,10 @@ Namespace C1.Win.C1FlexGrid
         Public UserData As Object
     End Class
 
-    ''' <summary>
-    ''' A block of cells from (r1, c1) to (r2, c2). Reading gives the top-left cell's value; writing
-    ''' sets every cell in the block.
-    ''' </summary>
+    ''' <summary>Cells (r1, c1) to (r2, c2). Reading gives the top-left cell's value; writing sets every cell.</summary>
     Public Class CellRange
         Private ReadOnly mGrid As C1FlexGrid
         Public r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer
-
         Friend Sub New(ByVal grid As C1FlexGrid, ByVal row1 As Integer, ByVal col1 As Integer, ByVal row2 As Integer, ByVal col2 As Integer)
             mGrid = grid : r1 = row1 : c1 = col1 : r2 = row2 : c2 = col2
         End Sub
@@ -447,7 +415,5 @@ Namespace C1.Win.C1FlexGrid
 End Namespace
 
 Namespace C1.Win.C1FlexGrid.Util.BaseControls
-    Public Enum BorderStyleEnum
-        None = 0 : FixedSingle = 1 : Fixed3D = 2
-    End Enum
+    Public Enum BorderStyleEnum : None = 0 : FixedSingle = 1 : Fixed3D = 2 : End Enum
 End Namespace
