@@ -367,7 +367,7 @@ Public Class EstimateSheetImporter
                         SaveDBLineData(genumReport.eDaika1, dwUtiwakeNo, 0, iGendaika, sField)
                         sDBDaika_hItemNo_old = sField(33)
                     End If
-                    For j = lRow + 6 To lRow + 38 Step 3
+                    For j = lRow + 6 To lRow + 39 Step 3
                         ' Summary rows end the item list so they are not stored as items.
                         If .Item(j + 1, 1).Text = "＊＊＊合計＊＊＊" OrElse .Item(j + 1, 1).Text = "＊＊単位当り＊＊" Then
                             Exit For

@@ -483,7 +483,7 @@ Public Class ExcelReportImporter2
 
                         ElseIf sValue1 Like "共通第*号" Then
 
-                            If Trim(.Item(lRowIndex + 2, 4).Text) = "(夜間)" Then
+                            If Trim(.Item(lRowIndex + 2, 2).Text) = "(夜間)" Then
                                 avString(25) = avString(25) & " (夜間)"
                             End If
 
@@ -699,7 +699,7 @@ Public Class ExcelReportImporter2
 
                         ElseIf sValue1 Like "共通第*号" Then
 
-                            If Trim(.Item(lRowIndex + 2, 4).Text) = "(夜間)" Then
+                            If Trim(.Item(lRowIndex + 2, 2).Text) = "(夜間)" Then
                                 avString(25) = avString(25) & " (夜間)"
                             End If
 

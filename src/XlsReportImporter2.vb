@@ -12,6 +12,7 @@ Public Class XlsReportImporter2
         eName = 24
         eRemark = 25
         eUnit = 26
+        eQuant1 = 27
         eUtiwakeNo = 33
         eDaikaNo = 33
         ePdfDataType = 34
@@ -244,7 +245,7 @@ Public Class XlsReportImporter2
                 ' 数量等
                 If lNumLevel < 4 Then
                     sData(genumCol.eUnit) = "式"
-                    sData(genumCol.eMusi) = "1"
+                    sData(genumCol.eQuant1) = "1"
                 Else
                     sData(genumCol.eUnit) = DeleteDoubleSpace(.Item(lSheetRow + 3, 28).Text)
                     If Len(sData(genumCol.eUnit)) = 0 Then
@@ -252,10 +253,10 @@ Public Class XlsReportImporter2
                         ' unchanged.
                         sData(genumCol.eUnit) = "　"
                     End If
-                    sData(genumCol.eMusi) = Format(.Item(lSheetRow + 3, 22).Text)
+                    sData(genumCol.eQuant1) = Format(.Item(lSheetRow + 3, 22).Text)
                     ' Quantities IsNumeric rejects, including empty cells, are stored as "0".
-                    If Not IsNumeric(sData(genumCol.eMusi)) Then
-                        sData(genumCol.eMusi) = "0"
+                    If Not IsNumeric(sData(genumCol.eQuant1)) Then
+                        sData(genumCol.eQuant1) = "0"
                     End If
 
                 End If
@@ -398,7 +399,7 @@ Public Class XlsReportImporter2
                         sData(genumCol.eUtiwakeNo) = sWork
                     End If
                     ' 数量
-                    sData(genumCol.eMusi) = 1
+                    sData(genumCol.eQuant1) = 1
                     ' 単位
                     sData(genumCol.eUnit) = "式"
 
@@ -460,9 +461,9 @@ Public Class XlsReportImporter2
                         sData(genumCol.eUnit) = "　"
                     End If
                     ' 数量 
-                    sData(genumCol.eMusi) = Format(.Item(lSheetRow + 3, 22).Text)
-                    If Not IsNumeric(sData(genumCol.eMusi)) Then
-                        sData(genumCol.eMusi) = "0"
+                    sData(genumCol.eQuant1) = Format(.Item(lSheetRow + 3, 22).Text)
+                    If Not IsNumeric(sData(genumCol.eQuant1)) Then
+                        sData(genumCol.eQuant1) = "0"
                     End If
                     ' 代価表Noを求める(AZ行 or BB行にあり)
                     sWork = .Item(lSheetRow + 3, 51).Text
@@ -590,7 +591,7 @@ Public Class XlsReportImporter2
                         sData(genumCol.eDaikaNo) = sWork
                     End If
                     ' 数量
-                    sData(genumCol.eMusi) = "1"
+                    sData(genumCol.eQuant1) = "1"
                     ' 単位
                     sData(genumCol.eUnit) = "　"
                     ' 数量を求める(
@@ -601,7 +602,7 @@ Public Class XlsReportImporter2
                         ' quantity at 1.
                         If .Item(lSheetRow + i, 1).Text = "＊＊＊合計＊＊＊" Then
                             If .Item(lSheetRow + i, 19).Text <> "" Then
-                                sData(genumCol.eMusi) = .Item(lSheetRow + i, 19).Text
+                                sData(genumCol.eQuant1) = .Item(lSheetRow + i, 19).Text
                             Else
                                 ' An empty total keeps quantity 1 on the table record but zeroes
                                 ' every line quantity of this table, including continuation pages.
@@ -627,7 +628,7 @@ Public Class XlsReportImporter2
                                 If .Item(lSheetRow + j + i, 1).Text = "＊＊＊合計＊＊＊" Then
                                     ' On later pages the total is taken without the empty check,
                                     ' so the empty-total flag is never set from these pages.
-                                    sData(genumCol.eMusi) = Format(.Item(lSheetRow + j + i, 19).Text)
+                                    sData(genumCol.eQuant1) = Format(.Item(lSheetRow + j + i, 19).Text)
                                     sData(genumCol.eUnit) = Trim(.Item(lSheetRow + j + i, 25).Text)
                                     Exit For
                                 End If
@@ -703,13 +704,13 @@ Public Class XlsReportImporter2
                         sData(genumCol.eUnit) = "　"
                     End If
                     ' 数量
-                    sData(genumCol.eMusi) = Format(.Item(lSheetRow + 1, 19).Text)
-                    If Not IsNumeric(sData(genumCol.eMusi)) Then
-                        sData(genumCol.eMusi) = "0"
+                    sData(genumCol.eQuant1) = Format(.Item(lSheetRow + 1, 19).Text)
+                    If Not IsNumeric(sData(genumCol.eQuant1)) Then
+                        sData(genumCol.eQuant1) = "0"
                     End If
                     ' For a table whose total was empty, every line quantity is stored as 0.
                     If bValUnitIsNull Then
-                        sData(genumCol.eMusi) = "0"
+                        sData(genumCol.eQuant1) = "0"
                     End If
                     ' 代価表Noを求める(AY行 or BA行にあり)
                     sWork = .Item(lSheetRow, 50).Text

@@ -364,10 +364,10 @@ Public Class XlsWorkbookImporter
 
                 lLineNo = lLineNo + 1
                 lRowIdx = lRowIdx + 1
-                ' The sheet is laid out in 13-row pages. Example: after row 11, lRowIdx becomes 12
-                ' and 13 Mod 13 = 0, so rows 12 to 14 are never read, reading resumes at 15 and
+                ' The sheet is laid out in 13-row pages. Example: after row 12, lRowIdx becomes 13,
+                ' so the next page's heading rows 13 to 15 are never read, reading resumes at 16 and
                 ' the page number goes up. LineNo does not count the skipped rows.
-                If (lRowIdx + 1) Mod 13 = 0 Then
+                If lRowIdx Mod 13 = 0 Then
                     lReportNo = lReportNo + 1
                     lRowIdx = lRowIdx + 3
                     ' プログレスメーター表示
