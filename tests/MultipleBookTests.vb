@@ -16,7 +16,7 @@ Public Class MultipleBookTests
         host.Import(XlsWorkbookImporterTests.MakeBook(host, "two.xlsx", 2), "9170001.def")
 
         Assert.Equal("内訳表 - 1つ目,内訳表 - 2つ目,Unchecked,Unchecked", sBooks)
-        Assert.Equal({"4/1/2/1|", "4/1/2/2|", "4/1/2/3|掘削", "4/1/2/4|運搬"}, host.Names("ReportId=4"))
+        Assert.Equal({"4/1/2/11|", "4/1/2/12|", "4/1/2/13|掘削", "4/1/2/14|運搬"}, host.Names("ReportId=4"))
         Assert.Empty(host.Messages)
     End Sub
 
