@@ -61,8 +61,8 @@ Public Sub GetDocumentNames(ByRef sDocumentNames As String(,))
     On Error Resume Next
 
     sDocumentNames(0, 4) = "経費計算書"
-    sDocumentNames(0, 7) = "内訳書"
-    sDocumentNames(1, 7) = "第,号内訳書"
+    sDocumentNames(0, 6) = "内訳書"
+    sDocumentNames(1, 6) = "第,号内訳書"
     sDocumentNames(0, 7) = "代価表"
     sDocumentNames(1, 7) = "第,号代価表"
 End Sub
