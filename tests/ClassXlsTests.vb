@@ -2,7 +2,7 @@ Imports System.IO
 
 ' ClassXls's own checks, through the class as the host calls it.
 Public Class ClassXlsTests
-    Private Shared Function SmallBook(ByVal host As TestHost) As String
+    Friend Shared Function SmallBook(ByVal host As TestHost) As String
         Dim wb As New TestWorkbook
         wb.SetRow("工事数量総括表", 3, 0, "道路改良工事" & vbLf & vbLf & vbLf & "ﾚﾍﾞﾙ 1")
         wb.Save(host.FilePath("book.xlsx"))

@@ -37,13 +37,6 @@ Public Class DialogTests
                End Function
     End Function
 
-    Private Shared Function Book(ByVal host As TestHost) As String
-        Dim wb As New TestWorkbook
-        wb.SetRow("工事数量総括表", 3, 0, "道路改良工事" & vbLf & vbLf & vbLf & "ﾚﾍﾞﾙ 1")
-        wb.Save(host.FilePath("book.xlsx"))
-        Return host.FilePath("book.xlsx")
-    End Function
-
     <Fact>
     Public Sub ThePickerRunsTheChosenLayoutAndPreselectsItNextTime()
         Dim sSaved As String = File.ReadAllText(msSetting)
@@ -54,18 +47,18 @@ Public Class DialogTests
             host.Xls.StaffMode = False
 
             host.DialogAnswer = Picker("902", "0009", colSeen)
-            Assert.Equal(0, host.Import(Book(host), ""))
+            Assert.Equal(0, host.Import(ClassXlsTests.SmallBook(host), ""))
             Assert.False(host.Xls.Cancel)
             Assert.Equal({"4/1/1/1|"}, host.Names())
 
             host.DialogAnswer = Picker("927", "1401", colSeen)
-            host.Import(Book(host), "")
+            host.Import(ClassXlsTests.SmallBook(host), "")
             Assert.Contains("一致しなかった", Assert.Single(host.Messages))
 
             ' Cancel imports nothing: the rows of the last import stay.
             host.DialogAnswer = Picker(Nothing, Nothing, colSeen)
             host.Progress.Clear()
-            Assert.Equal(0, host.Import(Book(host), ""))
+            Assert.Equal(0, host.Import(ClassXlsTests.SmallBook(host), ""))
             Assert.True(host.Xls.Cancel)
             Assert.Empty(host.Progress)
             Assert.Equal({"9020009 " & FOLDERS & " False", "9020009 " & FOLDERS & " False", "9271401 " & FOLDERS & " False"}, colSeen)
@@ -83,7 +76,7 @@ Public Class DialogTests
             Dim colSeen As New List(Of String)
             host.Xls.StaffMode = True
             host.DialogAnswer = Picker(Nothing, Nothing, colSeen)
-            host.Import(Book(host), "")
+            host.Import(ClassXlsTests.SmallBook(host), "")
             Assert.Equal({"9020009 902,908,917,927,933,940,944,999 True"}, colSeen)
         Finally
             File.WriteAllText(msSetting, sSaved)
@@ -102,7 +95,7 @@ Public Class DialogTests
                                 Click(frm, "cmdCancel")
                                 Return True
                             End Function
-        host.Import(Book(host), "")
+        host.Import(ClassXlsTests.SmallBook(host), "")
         Assert.Equal({"ヘルプファイル(BookDef.chm)が見つかりません。"}, host.Messages)
         Assert.True(host.Xls.Cancel)
     End Sub
