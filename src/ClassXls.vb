@@ -186,6 +186,7 @@ Imports C1.C1Excel
                     o.XlsToMdb(xlsBook(nConvertFile(lIdx)), ThatsNull(sSheetNames(lIdx)))
                 End If
             Next lIdx
+            Call CloseXls(xlsBook) 'エクセル閉じる
             gclsXls.ProgressSub("エクセル変換を終了中...", "4/4", 100)
 
             Call SetMdbStreamHeadCheckMultipleBook(sDocumentName)
