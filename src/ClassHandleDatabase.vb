@@ -85,7 +85,5 @@ Friend Class ClassHandleDatabase
             cmd.CommandText = "INSERT INTO " & msTable & " (" & sNames & ") VALUES (" & sParams & ");"
             cmd.ExecuteNonQuery()
         End Using
-        mcolFields.Clear()
-        mcolValues.Clear()
     End Sub
 End Class
