@@ -248,8 +248,8 @@ Imports C1.C1Excel
                                 "(LineNo>=" & ThatsNullNum(sStarts(1)) & " AND LineNo <=" & ThatsNullNum(sFinishs(1)) & ");")
                         ' For ReportId above 4, x is the user code and y the page. The ReportNo is
                         ' taken from the first LineNo=0 header row that matches, then all of that
-                        ' report's rows on that page are removed. ReportId values below 4 are
-                        ' ignored.
+                        ' report's rows are removed, on every page it runs over. ReportId values
+                        ' below 4 are ignored.
                         Case Is > 4 '明細書ではなく、複数系の書類の場合
                             If Not dt Is Nothing Then
                                 If dt.Rows.Count > 0 Then
@@ -260,7 +260,7 @@ Imports C1.C1Excel
                                     If Not dr Is Nothing Then
                                         If dr.Length > 0 Then
                                             nReportNo = CInt(dr(0).Item("ReportNo"))
-                                            gclsDbWork.Execute("DELETE FROM PdfStreamHead WHERE ReportId=" & nReportId & " AND ReportNo=" & nReportNo & " AND PageNo=" & nMiddlePage & ";")
+                                            gclsDbWork.Execute("DELETE FROM PdfStreamHead WHERE ReportId=" & nReportId & " AND ReportNo=" & nReportNo & ";")
                                         End If
                                     End If
                                 End If

@@ -300,7 +300,9 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
             lMitSub = lMitSub + 1
             lXlsPage = lXlsPage + 2
 
-            If lXlsPage Mod 32 = 0 Then
+            ' 32-row pages whose items start at row 3: the pair at row 29 is a page's last, and
+            ' row 31 steps on to row 35, row 3 of the next page.
+            If (lXlsPage + 1) Mod 32 = 0 Then
                 lMusi = lMusi + 1
                 lXlsPage = lXlsPage + 4
             End If
@@ -526,9 +528,9 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
             lMitSub = lMitSub + 1
             lXlsPage = lXlsPage + 2
             ' Detail pairs sit on rows 7, 9 and so on up to 39. After row 39 the offset is 41, and
-            ' one more row reaches the next page at 42. That gives 17 detail pairs per page.
+            ' one more row reaches the next page at 42. That gives 17 detail pairs per page. The
+            ' page number is raised at the next page's heading.
             If lXlsPage Mod 42 = 41 Then
-                lMitPage = lMitPage + 1
                 lXlsPage = lXlsPage + 1
                 gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
             End If
@@ -787,12 +789,11 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
             lXlsPage = lXlsPage + 2
 
             'bug-fix:第99号代価表の最後に見出し行のみ印刷された行があってしまっていた
+            ' The page number is raised at the next page's heading.
             If (lXlsPage + 1) Mod 42 = 36 Then
-                lMitPage = lMitPage + 1
                 lXlsPage = lXlsPage + 7
                 gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
             ElseIf (lXlsPage Mod 42 = 0) Then
-                lMitPage = lMitPage + 1
                 lXlsPage = lXlsPage + 1
                 gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
             End If

@@ -25,6 +25,9 @@ Friend Class FormDefOpen
         hlp.SetHelpNavigator(Me, Windows.Forms.HelpNavigator.TopicId)
         hlp.SetShowHelp(Me, True)
         hlp.SetHelpKeyword(Me, CStr(120))
+        ' Being the CancelButton gave cmdHelp DialogResult Cancel, which would close the picker
+        ' on a click or Escape; without it the help is shown and the picker stays open.
+        cmdHelp.DialogResult = System.Windows.Forms.DialogResult.None
         ' The result stays cancelled unless OK sets it otherwise.
         mbCancel = True
         msDefId = ""
@@ -377,10 +380,6 @@ End Sub
 
             Call System.Windows.Forms.Help.ShowHelp(Me, gsMLAppPath & "Help\BookDef.chm", HelpNavigator.TopicId, CObj(ss))
         End If
-
-        ' cmdHelp has DialogResult Cancel and is the form's CancelButton, so a click or Escape
-        ' would close the dialog. Resetting to None keeps it open after the help is shown.
-        Me.DialogResult = System.Windows.Forms.DialogResult.None
 
         If Err.Number = 0 Then Exit Sub
         Err.Clear()

@@ -410,9 +410,9 @@ Public Class XlsToMdbConverter
                 ' A row containing the item total marks the end of an item's line rows.
                 If InStr(.Item(lRow, 0).Text, "　　　　　　　　　　　　計") > 0 Then
                     ' A total row ends the current item, so reading jumps to the first row of the
-                    ' next 13-row page. For example, a total on row 20 gives Int(21/13)*13 + 13 =
-                    ' 26.
-                    lRow = Int((lRow + 1) / 13) * 13 + 14 - 1
+                    ' next 13-row page. For example, a total on row 20 or 25 gives Int(lRow/13)*13 +
+                    ' 13 = 26.
+                    lRow = Int(lRow / 13) * 13 + 13
                     ' A jump past the last row ends the sheet.
                     If lRow >= lRowsCnt Then Exit While
                 End If

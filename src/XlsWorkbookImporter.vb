@@ -438,9 +438,9 @@ Public Class XlsWorkbookImporter
             While lRowIdx < lRowCnt
 
                 ' A total row in column 0 ends the statement, and reading jumps to the top row of
-                ' the next page. Example: a total at row 10 gives Int(11 / 13) * 13 + 13 = 13.
+                ' the next page. Example: a total at row 10 or 12 gives Int(10 / 13) * 13 + 13 = 13.
                 If InStr(xlsSheet.Item(lRowIdx, 0).Text, "　　　　　　　　　　　　計") > 0 Then
-                    lRowIdx = Int((lRowIdx + 1) / 13) * 13 + 14 - 1
+                    lRowIdx = Int(lRowIdx / 13) * 13 + 13
                     If lRowIdx >= lRowCnt Then
                         Exit While
                     End If
@@ -723,7 +723,7 @@ Public Class XlsWorkbookImporter
                 If InStr(xlsSheet.Item(lRowIdx, 0).Text, "  　　　　　　　　　　　合計") > 0 Or _
                     InStr(xlsSheet.Item(lRowIdx, 0).Text, "  　　　　　　　　　　　単位当り") > 0 Then
 
-                    lRowIdx = Int((lRowIdx + 1) / 13) * 13 + 14 - 1
+                    lRowIdx = Int(lRowIdx / 13) * 13 + 13
 
                     ' A page is skipped when its first data row (top row + 3) lies in a merged
                     ' cell of column 0 or is itself a total row. A merged match moves lRowIdx, and

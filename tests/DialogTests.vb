@@ -83,20 +83,27 @@ Public Class DialogTests
         End Try
     End Sub
 
+    ' The help leaves the picker open, and OK still imports.
     <Fact>
     Public Sub TheHelpButtonSaysWhenTheHelpFileIsMissing()
-        Dim host As New TestHost
-        host.Xls.MLAppPath = host.Folder & "\"
-        Dim lStep As Integer = 0
-        host.DialogAnswer = Function(frm)
-                                lStep += 1
-                                If lStep = 1 Then Click(frm, "cmdHelp")
-                                If lStep < 10 Then Return False
-                                Click(frm, "cmdCancel")
-                                Return True
-                            End Function
-        host.Import(ClassXlsTests.SmallBook(host), "")
-        Assert.Equal({"ヘルプファイル(BookDef.chm)が見つかりません。"}, host.Messages)
-        Assert.True(host.Xls.Cancel)
+        Dim sSaved As String = File.ReadAllText(msSetting)
+        Try
+            Dim host As New TestHost
+            host.Xls.MLAppPath = host.Folder & "\"
+            Dim lStep As Integer = 0
+            Dim colSeen As New List(Of String)
+            host.DialogAnswer = Function(frm)
+                                    lStep += 1
+                                    If lStep = 1 Then Click(frm, "cmdHelp")
+                                    If lStep < 10 Then Return False
+                                    Return Picker("902", "0009", colSeen)(frm)
+                                End Function
+            host.Import(ClassXlsTests.SmallBook(host), "")
+            Assert.Equal({"ヘルプファイル(BookDef.chm)が見つかりません。"}, host.Messages)
+            Assert.False(host.Xls.Cancel)
+            Assert.Equal({"4/1/1/1|"}, host.Names())
+        Finally
+            File.WriteAllText(msSetting, sSaved)
+        End Try
     End Sub
 End Class

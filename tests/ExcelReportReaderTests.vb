@@ -75,9 +75,29 @@ Public Class ExcelReportReaderTests
 
         Assert.Equal(0, host.Import(host.FilePath("daika.xlsx"), "9271402.def"))
 
-        Assert.Equal({"7/1/2/0|材料費", "7/1/2/1|砂", "7/1/2/14|砕石", "7/1/4/15|セメント",
-                      "7/2/6/0|労務費", "7/2/6/1|普通作業員", "7/3/2/0|機械費"}, host.Names())
+        Assert.Equal({"7/1/2/0|材料費", "7/1/2/1|砂", "7/1/2/14|砕石", "7/1/3/15|セメント",
+                      "7/2/4/0|労務費", "7/2/4/1|普通作業員", "7/3/2/0|機械費"}, host.Names())
         Assert.Equal({1L, 2L, 3L}, host.Rows("LineNo=0").Rows.Cast(Of DataRow).Select(Function(r) r("USERCODE")))
         Assert.Empty(host.Messages)
+    End Sub
+
+    ' 経費計算 pages are 32 rows, their items from row 3 (row 29 is a page's last pair); each
+    ' 内訳書 page raises PageNo once.
+    <Fact>
+    Public Sub CostSheetAndBreakdownPagesStepOnce()
+        Dim host As New TestHost
+        Dim wb As New TestWorkbook
+        wb.SetCell("経費計算", 29, 2, "舗装工")
+        wb.SetCell("経費計算", 33, 2, "見出し")
+        wb.SetCell("経費計算", 35, 2, "橋梁工")
+        For lPage As Integer = 0 To 2
+            wb.SetCell("内訳書", lPage * 42, 3, "1")
+            wb.SetCell("内訳書", lPage * 42 + 7, 3, "u" & lPage)
+        Next
+        wb.Save(host.FilePath("pages.xlsx"))
+
+        Assert.Equal(0, host.Import(host.FilePath("pages.xlsx"), "9271402.def"))
+
+        Assert.Equal({"4/1/1/14|舗装工", "4/1/2/15|橋梁工", "6/1/2/0|", "6/1/2/1|u0", "6/1/3/18|u1", "6/1/4/35|u2"}, host.Names())
     End Sub
 End Class

@@ -20,6 +20,35 @@ Public Class MultipleBookTests
         Assert.Empty(host.Messages)
     End Sub
 
+    ' Unticking a sub-document drops its rows on every page it runs over.
+    <Fact>
+    Public Sub AnUntickedSubDocumentLosesTheRowsOfAllItsPages()
+        Dim host As New TestHost
+        Dim wb As New TestWorkbook
+        For s As Integer = 0 To 1
+            wb.SetRow("内訳表", s * 13 + 3, 0, " 道路改良工事")
+            wb.SetRow("内訳表", s * 13 + 4, 0, "       掘削", 100, "m3", Nothing, Nothing, vbLf & "明細　第1号表")
+            wb.SetRow("内訳表", s * 13 + 5, 0, "       盛土", 50, "m3", Nothing, Nothing, vbLf & "明細　第2号表")
+            wb.SetRow("内訳表", s * 13 + 6, 0, "   直接工事費計")
+            wb.SetRow("内訳表", s * 13 + 7, 0, "   工事費計")
+        Next
+        For Each kv In {(0, "明細　第1号", "掘削 100 m3当り"), (3, " a1", "人"), (13, "明細　第1号", "掘削 100 m3当り"), (16, " a2", "人"),
+                        (17, "　　　　　　　　　　　　計", Nothing), (26, "明細　第2号", "盛土 100 m3当り"), (29, " b1", "人"), (30, "　　　　　　　　　　　　計", Nothing)}
+            wb.SetRow("明細書", kv.Item1, 0, kv.Item2, Nothing, kv.Item3)
+        Next
+        wb.Save(host.FilePath("pages.xlsx"))
+        host.DialogAnswer = Function(frm)
+                                Dim gHead = DialogTests.Grid(frm, "gridHead"), gLower = DialogTests.Grid(frm, "gridLower")
+                                gHead.GetCellRange(1, 0, 2, 0).Checkbox = C1.Win.C1FlexGrid.CheckEnum.Checked
+                                gLower.GetCellRange(gLower.FindRow("1", 1, 7, True, True, False), 0).Checkbox = C1.Win.C1FlexGrid.CheckEnum.Unchecked
+                                DialogTests.Click(frm, "cmdOK")
+                                Return True
+                            End Function
+        host.Import(host.FilePath("pages.xlsx"), "9170001.def")
+
+        Assert.Equal({"5/2/4/0|盛土", "5/2/4/1|b1"}, host.Names("ReportId=5 AND LineNo>-1"))
+    End Sub
+
     <Fact>
     Public Sub TheIniBesideTheWorkbookChoosesTheBookWithoutTheDialog()
         Dim host As New TestHost

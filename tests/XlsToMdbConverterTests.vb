@@ -24,7 +24,7 @@ Public Class XlsToMdbConverterTests
     End Sub
 
     ' Rows 13-15 of each page are its heading; a 明細 table goes on over the page until its 計,
-    ' which jumps to the next page.
+    ' which jumps to the next page, also from a page's last row.
     <Fact>
     Public Sub SkipsPageHeadingsAndContinuesDetailTables()
         Dim host As New TestHost
@@ -34,7 +34,7 @@ Public Class XlsToMdbConverterTests
         wb.SetRow("内訳表", 16, 0, "       盛土", 20, "m3")
         wb.SetRow("内訳表", 17, 0, "   直接工事費計")
         For Each kv In {(0, "明細　第1号", "A 1 m3当り"), (3, " a1", "人"), (13, "明細　第1号", "A 1 m3当り"), (16, " a2", "人"),
-                        (17, "　　　　　　　　　　　　計", Nothing), (26, "明細　第2号", "B 1 m3当り"), (29, " b1", "人"), (30, "　　　　　　　　　　　　計", Nothing)}
+                        (25, "　　　　　　　　　　　　計", Nothing), (26, "明細　第2号", "B 1 m3当り"), (29, " b1", "人"), (30, "　　　　　　　　　　　　計", Nothing)}
             wb.SetRow("明細書", kv.Item1, 0, kv.Item2, Nothing, kv.Item3)
         Next
         wb.Save(host.FilePath("pages.xlsx"))

@@ -56,7 +56,7 @@ Public Class XlsWorkbookImporterTests
     End Sub
 
     ' Rows 13-15 of the next page are its heading; a 単価表 page whose first data row is merged
-    ' in column 0 is passed over after a 合計.
+    ' in column 0 is passed over after a 合計; a 計 or 合計 on a page's last row jumps to the next.
     <Fact>
     Public Sub SkipsPageHeadingsAndMergedUnitPricePages()
         Dim host As New TestHost
@@ -65,20 +65,26 @@ Public Class XlsWorkbookImporterTests
         wb.SetRow("内訳表", 15, 0, " 工種")
         wb.SetRow("内訳表", 16, 0, "       盛土", 20, "m3")
         wb.SetRow("内訳表", 17, 0, "   直接工事費計")
-        Dim AddTable = Sub(lRow As Integer, sCode As String, sName As String)
+        Dim AddTable = Sub(lRow As Integer, sCode As String, sName As String, lTotal As Integer)
                            wb.SetRow("単価表", lRow, 0, sCode, Nothing, sName, Nothing, Nothing, Nothing, "1 m3当り")
                            wb.SetRow("単価表", lRow + 3, 0, vbLf & sName & "1", 1, "人")
-                           wb.SetRow("単価表", lRow + 4, 0, "  　　　　　　　　　　　合計")
+                           wb.SetRow("単価表", lTotal, 0, "  　　　　　　　　　　　合計")
                        End Sub
-        AddTable(0, "施工　第1号", "A")
-        AddTable(13, "施工　第2号", "B")
-        AddTable(26, "施工　第3号", "C")
+        AddTable(0, "施工　第1号", "A", 4)
+        AddTable(13, "施工　第2号", "B", 17)
+        AddTable(26, "施工　第3号", "C", 38)
+        AddTable(39, "施工　第4号", "D", 43)
+        For Each kv In {(0, "明細　第1号", "E 1 m3当り"), (3, " e1", "人"), (12, "　　　　　　　　　　　　計", Nothing),
+                        (13, "明細　第2号", "F 1 m3当り"), (16, " f1", "人"), (17, "　　　　　　　　　　　　計", Nothing)}
+            wb.SetRow("明細書", kv.Item1, 0, kv.Item2, Nothing, kv.Item3)
+        Next
         wb.Merge("単価表", 16, 17, 0, 6)
         wb.Save(host.FilePath("pages.xlsx"))
 
         Assert.Equal(0, host.Import(host.FilePath("pages.xlsx"), "9170001.def"))
 
-        Assert.Equal({"4/1/1/10|掘削", "4/1/2/11|盛土", "6/1/2/0|A", "6/1/2/1|A1", "6/2/3/0|C", "6/2/3/1|C1"}, host.Names())
+        Assert.Equal({"4/1/1/10|掘削", "4/1/2/11|盛土", "5/1/2/0|E", "5/1/2/1|e1", "5/2/3/0|F", "5/2/3/1|f1",
+                      "6/1/2/0|A", "6/1/2/1|A1", "6/2/3/0|C", "6/2/3/1|C1", "6/3/4/0|D", "6/3/4/1|D1"}, host.Names("LineNo>-1 AND HNAME IS NOT NULL"))
         Assert.Empty(host.Messages)
     End Sub
 End Class
