@@ -25,8 +25,8 @@ Friend Class FormDefOpen
         hlp.SetHelpNavigator(Me, Windows.Forms.HelpNavigator.TopicId)
         hlp.SetShowHelp(Me, True)
         hlp.SetHelpKeyword(Me, CStr(120))
-        ' Being the CancelButton gave cmdHelp DialogResult Cancel, which would close the picker
-        ' on a click or Escape; without it the help is shown and the picker stays open.
+        ' The designer gives cmdHelp DialogResult Cancel, which would close the picker on a
+        ' click; without it the help is shown and the picker stays open.
         cmdHelp.DialogResult = System.Windows.Forms.DialogResult.None
         ' The result stays cancelled unless OK sets it otherwise.
         mbCancel = True
@@ -110,10 +110,8 @@ Friend Class FormDefOpen
         Dim lstartrow As Integer
 
         sPath = GetLocalSettingFilePath(True)
-        ' Without the settings file, neither saved position is restored.
-        If Not System.IO.File.Exists(sPath) Then
-            Exit Sub
-        End If
+        ' Without the settings file GetXmlSettingStr returns "", so no saved position is restored
+        ' and the first folder and file are selected.
 
         lstartrow = -1
         With gridFolder

@@ -83,6 +83,22 @@ Public Class DialogTests
         End Try
     End Sub
 
+    ' Escape presses ｷｬﾝｾﾙ: the picker closes as cancelled, without the help.
+    <Fact>
+    Public Sub EscapeCancelsThePicker()
+        Dim host As New TestHost
+        Dim lStep As Integer = 0
+        host.DialogAnswer = Function(frm)
+                                lStep += 1
+                                If lStep = 1 Then frm.BeginInvoke(New Action(Sub() frm.GetType().GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {Keys.Escape})))
+                                If lStep = 20 Then Click(frm, "cmdCancel")
+                                Return False
+                            End Function
+        host.Import(ClassXlsTests.SmallBook(host), "")
+        Assert.True(host.Xls.Cancel)
+        Assert.Empty(host.Messages)
+    End Sub
+
     ' The help leaves the picker open, and OK still imports.
     <Fact>
     Public Sub TheHelpButtonSaysWhenTheHelpFileIsMissing()
