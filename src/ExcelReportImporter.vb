@@ -90,9 +90,9 @@ Public Class ExcelReportImporter
         Call ReplaceNotReadUnicode(xlsBook.Sheets(sSheetName), &H2113, "L")
 
         ' Each sheet gets an equal slice of 0-100 for progress. With 4 sheets, the third call gets
-        ' 50 to 75. Int truncates, so with 3 sheets the slices are 0-33, 33-66 and 66-99.
+        ' 50 to 75. Int truncates, so with 3 sheets the slices are 0-33, 33-66 and 66-100.
         lMsgStart = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
-        If mlCalcSheetCount = xlsBook.Sheets.Count Then
+        If mlCalcSheetCount = xlsBook.Sheets.Count - 1 Then
             lMsgEnd = 100
         Else
             lMsgEnd = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)
@@ -163,6 +163,9 @@ Public Class ExcelReportImporter
         Dim lRowMdb As Integer
         Dim lDetailNo As Integer
         Dim sStream32 As String
+        Dim ii As Integer
+        Dim asWork1() As String
+        Dim lWork As Integer
 
         With xlsSheet
             lRowExcelCount = .Rows.Count
@@ -221,12 +224,20 @@ Public Class ExcelReportImporter
                     asStream(33) = sStream32
                     asStream(34) = genumReport.eDaika1
                 ElseIf sStream32 Like "第*号代価表参照" Then
-                    ' Hyphens are dropped before the number is taken here. This differs from the
-                    ' base-1000 encoding used by the breakdown and price-table sheets.
-                    sStream32 = Replace(sStream32, "-", "")
-                    sStream32 = GetNumInText(sStream32)
+                    ' The number takes the base-1000 encoding of the price-table sheets, e.g.
+                    ' "第3-2号代価表参照" gives 3002.
+                    asWork1 = Split(Mid(sStream32, 2, InStr(sStream32, "号") - 2), "-")
 
-                    asStream(33) = sStream32
+                    lWork = 0
+                    For ii = UBound(asWork1) To 0 Step -1
+                        If IsNumeric(asWork1(ii)) Then
+                            lWork = lWork + ThatsNullNum(asWork1(ii)) * 1000 ^ Math.Abs(ii - UBound(asWork1))
+                        Else
+                            lWork = lWork + (Asc(UCase(asWork1(ii))) - 65 + 100) * 1000 ^ Math.Abs(ii - UBound(asWork1))
+                        End If
+                    Next
+
+                    asStream(33) = lWork
                     asStream(34) = genumReport.eDaika2
                 End If
 
@@ -513,9 +524,9 @@ Public Class ExcelReportImporter
 
             bInPage = True
             While (lRowExcel < lRowExcelCount - 1)
-                ' A 諸雑費 row ends a price table. The rest of that page is then skipped by scanning
-                ' forward to the next 代価表 title row.
-                If Replace(.Item(lRowExcel + 1, 4).Text, " ", "") = "諸雑費" Then
+                ' A 諸雑費 row ends a price table. Once that pair is stored, the rest of the page is
+                ' skipped by scanning forward to the next 代価表 title row.
+                If lRowExcel > 0 AndAlso Replace(.Item(lRowExcel - 1, 4).Text, " ", "") = "諸雑費" Then
                     bInPage = True
                 End If
                 If bInPage Then

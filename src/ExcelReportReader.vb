@@ -190,6 +190,10 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
     Dim lMitSub As Integer
     Dim sMitumori As String
 
+    Dim strAryRenban() As String
+    Dim i21 As Integer
+    Dim o1 As Integer
+
     '進捗
     gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
 
@@ -256,18 +260,31 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
 
             '参照内訳書
             sMitumori = Trim(.Item(lXlsPage + 1, 15).Text)
-            ' Column 15 names the referenced sheet, and * accepts any text between 第 and 号. For a
-            ' 代価表 reference the hyphens are removed first, so GetNumInText sees the parts joined
-            ' together.
+            ' Column 15 names the referenced sheet, and * accepts any text between 第 and 号. A
+            ' 代価表 number is coded as the 代価表 headings are, e.g. "第3-12号代価表" gives 312.
             If sMitumori Like "第*号内訳書" Then
                 sMitumori = CType(GetNumInText(sMitumori), String)
                 aryItem(33) = sMitumori
                 aryItem(34) = CType(6, String)
             Else
                 If sMitumori Like "第*号代価表" Then
-                    sMitumori = Replace(sMitumori, "-", "")
-                    sMitumori = CType(GetNumInText(sMitumori), String)
-                    aryItem(33) = sMitumori
+                    strAryRenban = Split(Mid(sMitumori, 2, InStr(sMitumori, "号") - 2), "-")
+                    o1 = 0
+                    For i21 = UBound(strAryRenban) To 0 Step -1
+                        If IsNumeric(strAryRenban(i21)) Then
+                            o1 = o1 + (CType(ThatsNullNum(strAryRenban(i21)), Double) * (100 ^ Math.Abs(i21 - UBound(strAryRenban))))
+                        Else
+                            Select Case strAryRenban(i21)
+                                Case "A"
+                                    o1 = o1 + 10000
+                                Case "B"
+                                    o1 = o1 + 20000
+                                Case "C"
+                                    o1 = o1 + 30000
+                            End Select
+                        End If
+                    Next
+                    aryItem(33) = CType(o1, String)
                     aryItem(34) = CType(7, String)
                 End If
             End If

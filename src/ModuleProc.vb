@@ -374,6 +374,8 @@ Friend Module ModuleProc
                     End If
                 End If
             Next
+            ' When no folder could be shortened the path stays as it was.
+            If lCName = 0 Then sRight = ""
         End If
 
         ToShortPathName = ToShortPathName & sRight
@@ -434,8 +436,9 @@ Friend Module ModuleProc
     Friend Sub ReplaceNotReadUnicode(ByRef xlsSheet As XLSheet, lFindCharCode As Integer, sReplaceString As String)
         On Error Resume Next
         ' Cell (1,1) is overwritten with the search character during the scan and restored
-        ' afterwards. Under Resume Next the restore still runs if a step in between fails.
-        Dim sSavedA1 As String = ThatsNull(xlsSheet(1, 1).Value)
+        ' afterwards, with its own type and its own search characters replaced. Under Resume Next
+        ' the restore still runs if a step in between fails.
+        Dim vSavedA1 As Object = xlsSheet(1, 1).Value
         Dim sNotReadChar As Char = ChrW(lFindCharCode)
         Dim sFindChar As String = sNotReadChar
         xlsSheet(1, 1).Value = sFindChar
@@ -450,7 +453,7 @@ Friend Module ModuleProc
                 End If
             Next
         Next
-        xlsSheet(1, 1).Value = sSavedA1
+        xlsSheet(1, 1).Value = If(TypeOf vSavedA1 Is String, Replace(vSavedA1, sFindChar, sReplaceString), vSavedA1)
 
         If Err.Number <> 0 Then Err.Clear()
     End Sub

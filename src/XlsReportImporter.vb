@@ -226,9 +226,9 @@ Public Class XlsReportImporter
                     ColX(24) = Trim(sText)
                 ElseIf Left(sText, 6) = Space(6) Then
                     ColX(23) = Trim(sText)
-                ElseIf Left(sText, 4) = Space(lWork - 2) Then
+                ElseIf Left(sText, 4) = Space(4) Then
                     ColX(22) = Trim(sText)
-                ElseIf Left(sText, 2) = Space(lWork - 4) Then
+                ElseIf Left(sText, 2) = Space(2) Then
                     ColX(21) = Trim(sText)
                 Else
                     If Left(sText, 1) <> Space(1) Then
@@ -266,7 +266,7 @@ Public Class XlsReportImporter
                     ElseIf sText Like "単*号" Then
                         ColX(33) = sValNumber
                         ColX(34) = genumReport.eDaika4
-                    ElseIf sText Like "Ｊ*号" Then
+                    ElseIf sText Like "J*号" Then
                         ColX(33) = sValNumber
                         ColX(34) = genumReport.eDaika5
                     End If
@@ -442,7 +442,7 @@ Public Class XlsReportImporter
                     ElseIf sText Like "単*号" Then
                         ColX(33) = sValNumber
                         ColX(34) = genumReport.eDaika4
-                    ElseIf sText Like "Ｊ*号" Then
+                    ElseIf sText Like "J*号" Then
                         ColX(33) = sValNumber
                         ColX(34) = genumReport.eDaika5
                     End If
@@ -614,7 +614,7 @@ Public Class XlsReportImporter
                     ElseIf sText Like "単*号" Then
                         ColX(33) = sValNumber
                         ColX(34) = genumReport.eDaika4
-                    ElseIf sText Like "Ｊ*号" Then
+                    ElseIf sText Like "J*号" Then
                         ColX(33) = sValNumber
                         ColX(34) = genumReport.eDaika5
                     End If

@@ -11,7 +11,7 @@ Public Class ExcelReportImporterTests
         wb.SetRow("費目", 2, 1, "道路改良工", "L=100m")
         wb.SetRow("費目", 3, 3, "式", Nothing, 1) : wb.SetCell("費目", 3, 12, "第1号内訳書参照")
         wb.SetRow("費目", 4, 1, "盛土工")
-        wb.SetRow("費目", 5, 2, "路体", ChrW(&H33A5), Nothing, 1200)
+        wb.SetRow("費目", 5, 2, "路体", ChrW(&H33A5), Nothing, 1200) : wb.SetCell("費目", 5, 12, "第1-2号代価表参照")
         wb.SetRow("費目", 6, 1, "共通仮設費")
         wb.SetRow("費目", 8, 1, "読まれない")
         wb.SetRow("費目", 11, 3, "式")
@@ -30,7 +30,8 @@ Public Class ExcelReportImporterTests
         wb.SetRow(D, 1, 2, 1) : wb.SetCell(D, 1, 9, "代価表")
         wb.SetCell(D, 2, 4, "舗装工") : wb.SetCell(D, 3, 4, "表層")
         wb.SetRow(D, 4, 21, 100, "m2")
-        ' Items: name 4 and sub-name 6 on the lower row, otherwise as in 内訳書; 諸雑費 ends the table.
+        ' Items: name 4 and sub-name 6 on the lower row, otherwise as in 内訳書; 諸雑費 is the table's
+        ' last line.
         wb.SetCell(D, 7, 8, "13mm") : wb.SetCell(D, 7, 13, 12.5)
         wb.SetRow(D, 8, 4, "アスファルト混合物", Nothing, "密粒度") : wb.SetCell(D, 8, 11, "t")
         wb.SetCell(D, 9, 13, 43)
@@ -42,10 +43,11 @@ Public Class ExcelReportImporterTests
 
         ' The head rows take name, spec and unit of the line that refers to them.
         Assert.Equal({"4/1/1/1|道路改良工", "4/1/1/2|盛土工", "6/1/2/0|道路改良工", "6/1/2/1|舗装工", "6/1/2/2|区画線工 実線",
-                      "7/1/2/0|舗装工", "7/1/2/1|アスファルト混合物 密粒度", "7/1/2/2|乳剤"}, host.Names())
+                      "7/1/2/0|舗装工", "7/1/2/1|アスファルト混合物 密粒度", "7/1/2/2|乳剤", "7/1/2/3|諸雑費"}, host.Names())
         Dim dt = host.Rows()
         Assert.Equal({"L=100m", "式", 1.0, 1L, 6L}, {dt.Rows(0)("HSTAND"), dt.Rows(0)("HUNIT"), dt.Rows(0)("QUANTITY1"), dt.Rows(0)("USERCODE"), dt.Rows(0)("USERCODETYPE")})
-        Assert.Equal({"路体", "m3", 1200.0, 0L}, {dt.Rows(1)("HSTAND"), dt.Rows(1)("HUNIT"), dt.Rows(1)("QUANTITY1"), dt.Rows(1)("USERCODETYPE")})
+        ' 第1-2号代価表 is coded 1*1000+2, as the 代価表 titles are.
+        Assert.Equal({"路体", "m3", 1200.0, 1002L, 7L}, {dt.Rows(1)("HSTAND"), dt.Rows(1)("HUNIT"), dt.Rows(1)("QUANTITY1"), dt.Rows(1)("USERCODE"), dt.Rows(1)("USERCODETYPE")})
         Assert.Equal({"L=100m", "式", 1L, 6L}, {dt.Rows(2)("HSTAND"), dt.Rows(2)("HUNIT"), dt.Rows(2)("USERCODE"), dt.Rows(2)("USERCODETYPE")})
         Assert.Equal({"t=5cm", "m2", 250.0, 1L, 7L}, {dt.Rows(3)("HSTAND"), dt.Rows(3)("HUNIT"), dt.Rows(3)("QUANTITY1"), dt.Rows(3)("USERCODE"), dt.Rows(3)("USERCODETYPE")})
         Assert.Equal({"W=15cm", "m", 120.0, "白線"}, {dt.Rows(4)("HSTAND"), dt.Rows(4)("HUNIT"), dt.Rows(4)("QUANTITY1"), dt.Rows(4)("OUTLINE1")})

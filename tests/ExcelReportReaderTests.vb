@@ -16,6 +16,7 @@ Public Class ExcelReportReaderTests
         wb.SetCell(K, 5, 1, "01")
         wb.SetCell(K, 7, 2, "舗装工")
         wb.SetRow(K, 8, 4, "式", Nothing, 1)
+        wb.SetCell(K, 8, 15, "第1-2号代価表")
         wb.SetCell(K, 9, 2, "共 通 仮 設 費")
         wb.SetCell(K, 11, 2, "無視")
         wb.SetCell(U, 0, 3, "1")
@@ -28,7 +29,7 @@ Public Class ExcelReportReaderTests
         wb.SetCell(U, 9, 21, "備考")
         wb.SetRow(U, 10, 8, "m3", Nothing, 50)
         wb.SetRow(D, 0, 3, "1-2", Nothing, Nothing, Nothing, Nothing, "代価表")
-        wb.SetRow(D, 1, 1, "掘削", Nothing, "バックホウ")
+        wb.SetRow(D, 1, 1, "掘削" & ChrW(&H33A5), Nothing, "バックホウ")
         wb.SetCell(D, 2, 1, "土砂")
         wb.SetRow(D, 4, 18, 100, "m3")
         wb.SetCell(D, 7, 3, "運転手")
@@ -39,11 +40,12 @@ Public Class ExcelReportReaderTests
 
         ' The code-column pair (row 5) is not stored but takes LineNo 2.
         Assert.Equal({"4/1/1/1|道路工", "4/1/1/3|舗装工", "6/1/2/0|道路工", "6/1/2/1|掘削", "6/1/2/2|残土処理",
-                      "7/1/2/0|掘削 土砂", "7/1/2/1|運転手"}, host.Names())
+                      "7/1/2/0|掘削m3 土砂", "7/1/2/1|運転手"}, host.Names())
         Dim dt = host.Rows()
         Assert.Equal("車道部|式|1|1|6|", Fields(dt.Rows(0)))
         Assert.Equal("|式|1|1|6|", Fields(dt.Rows(2)))
         ' A 第1-2号代価表 reference is coded 1*100+2, as is the 代価表 heading "1-2".
+        Assert.Equal("|式|1|102|7|", Fields(dt.Rows(1)))
         Assert.Equal("土砂|m3|120.5|102|7|", Fields(dt.Rows(3)))
         Assert.Equal("|m3|50|0|0|備考", Fields(dt.Rows(4)))
         Assert.Equal("バックホウ|m3|100|102|7|", Fields(dt.Rows(5)))

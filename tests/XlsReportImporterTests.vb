@@ -1,6 +1,6 @@
 Public Class XlsReportImporterTests
     ' 9082191: every sheet is read; items take three rows (name in the second, spec, quantity, unit
-    ' and Ａ/Ｂ/Ｃ/特/単/Ｊ…号 reference in the third); PageNo is the sheet's index.
+    ' and Ａ/Ｂ/Ｃ/特/単/J…号 reference in the third); PageNo is the sheet's index.
     <Fact>
     Public Sub ImportsBreakdownAndReferencedPriceSheets()
         Dim host As New TestHost
@@ -50,6 +50,26 @@ Public Class XlsReportImporterTests
         Assert.Equal({"DID区間無し", "m3", 10.0, 2003L, 6L}, {r("HSTAND"), r("HUNIT"), r("QUANTITY1"), r("USERCODE"), r("USERCODETYPE")})
         Assert.Equal({"10t積級", 0.3}, {dt.Rows(8)("HSTAND"), dt.Rows(8)("QUANTITY1")})
         Assert.Empty(host.Messages)
+    End Sub
+
+    ' Indents of 0, 2, 4, 6 and a deepest 8 give levels 0 to 3 and the name; a J…号 reference
+    ' (half-width, as its UserCodeFormat) links to type 10.
+    <Fact>
+    Public Sub LevelsFollowADeepestIndentOfEightAndJReferencesLink()
+        Dim host As New TestHost
+        Dim wb As New TestWorkbook
+        Const U As String = "本工事費内訳書"
+        For Each kv In {(4, "道路改良工事"), (7, "  道路土工"), (10, "    掘削工"), (13, "      掘削"), (16, "        土砂掘削"), (19, "直接工事費計")}
+            wb.SetRow(U, kv.Item1, 0, kv.Item2)
+        Next
+        wb.SetRow(U, 17, 0, "", 1200, "m3", Nothing, Nothing, "J3号")
+        wb.Save(host.FilePath("levels.xlsx"))
+
+        Assert.Equal(0, host.Import(host.FilePath("levels.xlsx"), "9082191.def"))
+
+        Dim dt = host.Rows()
+        Assert.Equal({"道路改良工事", "道路土工", "掘削工", "掘削", "土砂掘削"}, {dt.Rows(0)("LEVEL0"), dt.Rows(1)("LEVEL1"), dt.Rows(2)("LEVEL2"), dt.Rows(3)("LEVEL3"), dt.Rows(4)("HNAME")})
+        Assert.Equal({3000L, 10L}, {dt.Rows(4)("USERCODE"), dt.Rows(4)("USERCODETYPE")})
     End Sub
 
     ' 内訳書 pages are 40 rows (row 40-42 head the next page), 代価 pages 42; a page under the same
