@@ -354,7 +354,7 @@ Imports C1.C1Excel
                         For lgetIdx = 0 To UBound(nConvertFile)
                             'シート名配列にシート名をセット
                             sSheetNames(lgetIdx) = xlsBook(lIdx).Sheets(lgetIdx).Name
-                            nConvertFile(lgetIdx) = 0
+                            nConvertFile(lgetIdx) = lIdx
                         Next
                     End If
 

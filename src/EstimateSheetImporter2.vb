@@ -92,9 +92,8 @@ Public Class EstimateSheetImporter2
             For lRow = 0 To .Rows.Count - 1
                 For lCol = 0 To .Columns.Count - 1
                     sWork1 = ThatsNull(.Item(lRow, lCol).Text)
-                    ' Only a marker found after the first character is replaced, so a cell that
-                    ' begins with "_x000D_" keeps it.
-                    If sWork1.IndexOf("_x000D_") > 0 Then
+                    ' Every marker is replaced, also one at the start of a cell.
+                    If sWork1.IndexOf("_x000D_") > -1 Then
                         .Item(lRow, lCol).Value = Replace(sWork1, "_x000D_", " ")
                     End If
                 Next

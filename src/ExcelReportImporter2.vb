@@ -86,10 +86,10 @@ Public Class ExcelReportImporter2
         Dim lVal1 As Integer
 
         ' Each sheet gets an equal share of the 0–100 progress range. With 3 sheets, Int(100 / 3)
-        ' = 33, so the calls get 0–33, 33–66 and 66–99.
+        ' = 33, so the calls get 0–33, 33–66 and 66–100.
         lMsgStart = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount)
 
-        If mlCalcSheetCount = xlsBook.Sheets.Count Then
+        If mlCalcSheetCount = xlsBook.Sheets.Count - 1 Then
             lMsgEnd = 100
         Else
             lMsgEnd = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)

@@ -437,6 +437,7 @@ Friend Class FormCheckMultipleBook
                     End If
                 End If
             Next p
+        Catch
         Finally
             Err.Clear()
         End Try

@@ -487,9 +487,9 @@ Module ModuleGridConvert
         If Not bSkip Then
             If e.KeyCode = Keys.Delete AndAlso Not e.Shift Then
                 ' Delete without Shift only opens the editor with empty text, and the cell changes
-                ' once that edit is committed.
+                ' once that edit is committed. A cell that starts no editor is left as it is.
                 gridTarget.StartEditing()
-                gridTarget.Editor.Text = ""
+                If Not gridTarget.Editor Is Nothing Then gridTarget.Editor.Text = ""
             ElseIf e.KeyCode = Keys.C AndAlso e.Control Then
                 ' The clipboard is cleared first, so copying an empty cell leaves it empty rather
                 ' than holding older text.

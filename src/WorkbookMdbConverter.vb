@@ -83,7 +83,7 @@ Public Class WorkbookMdbConverter
         lMsgStart = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
         ' Each sheet gets an equal share of 0–100. Example: with 3 sheets, the second call reports
         ' 33 to 66.
-        If mlCalcSheetCount = xlsBook.Sheets.Count Then
+        If mlCalcSheetCount = xlsBook.Sheets.Count - 1 Then
             lMsgEnd = 100
         Else
             lMsgEnd = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)

@@ -111,6 +111,7 @@ Public Class XlsReportImporter2
         Dim bEndKousyu As Boolean
         Dim bEndDaika As Boolean
         Dim lUtiwakeNo, lDaikaNo As Long
+        Dim lErr As Long
 
         ' Progress bar を表示
         gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
@@ -142,17 +143,19 @@ Public Class XlsReportImporter2
                 ' heading they read, or to "END" when a statement closes. A page whose heading
                 ' cell is empty therefore continues the statement or table that came before it.
                 If ThatsNull(.Item(lCurrentRow + 2, 2).Text) Like "第*号内訳書" Or (.Item(lCurrentRow + 2, 2).Text = "" And sSheetName Like "第*号内訳書") Then
-                    XlsToMdbUtiwake(xlsSheet, lCurrentRow, lPage, lLine, lUtiwakeNo, sSheetName)
+                    lErr = XlsToMdbUtiwake(xlsSheet, lCurrentRow, lPage, lLine, lUtiwakeNo, sSheetName)
                 ElseIf .Item(lCurrentRow + 2, 2).Text Like "第*号代価表" Or (.Item(lCurrentRow + 2, 2).Text = "" And sSheetName Like "第*号代価表") Then
                     ' bEndDaika is handed over as the empty-total flag of XlsToMdbDaika and kept
                     ' here between pages.
-                    XlsToMdbDaika(xlsSheet, lCurrentRow, lPage, lLine, lDaikaNo, sSheetName, bEndDaika)
+                    lErr = XlsToMdbDaika(xlsSheet, lCurrentRow, lPage, lLine, lDaikaNo, sSheetName, bEndDaika)
                 Else
                     ' 内訳見出し 
                     If Not bEndKousyu Then
-                        XlsToMdbKousyu(xlsSheet, lCurrentRow, lPage, lLine, bEndKousyu)
+                        lErr = XlsToMdbKousyu(xlsSheet, lCurrentRow, lPage, lLine, bEndKousyu)
                     End If
                 End If
+                ' A reader's error is kept as the result.
+                If lErr <> 0 Then XlsToMdb2 = lErr
                 ' The page number also advances for blocks that add nothing. The progress value
                 ' scales the row into lMsgStart..lMsgEnd; with 860 rows, row 86 gives Int(86 / 860
                 ' * 80) + 10 = 18.
