@@ -34,4 +34,14 @@ Public Class Class1010013CsvTests
         Assert.Equal({1L, 6L}, {r("USERCODE"), r("USERCODETYPE")})
         Assert.Empty(host.Messages)
     End Sub
+
+    ' A CSV that cannot be opened shows the error and ends the import with nothing read.
+    <Fact>
+    Public Sub ACsvThatCannotBeOpenedShowsTheError()
+        Dim host As New TestHost
+        Assert.Equal(0, host.ImportCsv(host.FilePath("missing.csv"), "1010013.def"))
+        Assert.StartsWith("エラーが発生しました。", host.Messages(0))
+        Assert.Contains("一致しなかった", host.Messages(1))
+        Assert.Empty(host.Rows().Rows)
+    End Sub
 End Class
