@@ -162,7 +162,7 @@ Imports C1.C1Excel
                 o = New MainCostSheetImporter
             Case Else
                 ShowError()
-                lRes = 999
+                lRes = glUNDEFINEERRNO
                 o = Nothing
         End Select
         If lRes = 0 Then
@@ -238,7 +238,7 @@ Imports C1.C1Excel
                     ' range.
                     ReDim Preserve sSelects(2)
                     Select Case ThatsNullNum(sSelects(0))
-                        Case 4
+                        Case genumReport.eUtiwake
                             sStarts = Split(sSelects(1), ".")
                             ReDim Preserve sStarts(1)
                             sFinishs = Split(sSelects(2), ".")
@@ -250,7 +250,7 @@ Imports C1.C1Excel
                         ' taken from the first LineNo=0 header row that matches, then all of that
                         ' report's rows are removed, on every page it runs over. ReportId values
                         ' below 4 are ignored.
-                        Case Is > 4 '明細書ではなく、複数系の書類の場合
+                        Case Is > genumReport.eUtiwake '明細書ではなく、複数系の書類の場合
                             If Not dt Is Nothing Then
                                 If dt.Rows.Count > 0 Then
                                     nReportId = CInt(ThatsNullNum(sSelects(0)))
@@ -277,7 +277,7 @@ Imports C1.C1Excel
         Dim sCurDir, sFileName As String
         Dim sExt As String
         Dim lPos As Integer
-        Dim lgetIdx, lgeIdx As Integer
+        Dim lSheetIdx, lNameIdx As Integer
         Dim sPath As String
 
 
@@ -335,13 +335,13 @@ Imports C1.C1Excel
                 If OpenXlsBook(sPath, xlsBook(lIdx)) = 0 Then
                     'シート選択個別の処理
                     If sSheetNames(0) <> "*" Then '個別の項目の場合
-                        For lgetIdx = 0 To xlsBook(lIdx).Sheets.Count - 1
+                        For lSheetIdx = 0 To xlsBook(lIdx).Sheets.Count - 1
                             ' Scanning from the end and leaving at the first match means that, for
                             ' a repeated sheet name, only the highest index is mapped. A later
                             ' book that has the same sheet overwrites an earlier book's mapping.
-                            For lgeIdx = UBound(sSheetNames) To 0 Step -1
-                                If xlsBook(lIdx).Sheets(lgetIdx).Name = sSheetNames(lgeIdx) Then
-                                    nConvertFile(lgeIdx) = lIdx
+                            For lNameIdx = UBound(sSheetNames) To 0 Step -1
+                                If xlsBook(lIdx).Sheets(lSheetIdx).Name = sSheetNames(lNameIdx) Then
+                                    nConvertFile(lNameIdx) = lIdx
                                     Exit For
                                 End If
                             Next
@@ -351,10 +351,10 @@ Imports C1.C1Excel
                         'シート数の配列の添字設定
                         ReDim sSheetNames(xlsBook(lIdx).Sheets.Count - 1)
                         ReDim nConvertFile(xlsBook(lIdx).Sheets.Count - 1)
-                        For lgetIdx = 0 To UBound(nConvertFile)
+                        For lSheetIdx = 0 To UBound(nConvertFile)
                             'シート名配列にシート名をセット
-                            sSheetNames(lgetIdx) = xlsBook(lIdx).Sheets(lgetIdx).Name
-                            nConvertFile(lgetIdx) = lIdx
+                            sSheetNames(lSheetIdx) = xlsBook(lIdx).Sheets(lSheetIdx).Name
+                            nConvertFile(lSheetIdx) = lIdx
                         Next
                     End If
 
@@ -369,7 +369,7 @@ Imports C1.C1Excel
         Dim lIdx As Integer
 
         For lIdx = 0 To UBound(xlsBook)
-            If xlsBook(lIdx) Is Nothing = False Then
+            If Not xlsBook(lIdx) Is Nothing Then
                 Call xlsBook(lIdx).Dispose()
                 xlsBook(lIdx) = Nothing
             End If
@@ -497,7 +497,7 @@ Imports C1.C1Excel
                 o = New Class1010013Csv
             Case Else
                 ShowError()
-                lRes = 999
+                lRes = glUNDEFINEERRNO
                 o = Nothing
         End Select
         If lRes = 0 Then

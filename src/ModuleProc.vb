@@ -439,8 +439,7 @@ Friend Module ModuleProc
         ' afterwards, with its own type and its own search characters replaced. Under Resume Next
         ' the restore still runs if a step in between fails.
         Dim vSavedA1 As Object = xlsSheet(1, 1).Value
-        Dim sNotReadChar As Char = ChrW(lFindCharCode)
-        Dim sFindChar As String = sNotReadChar
+        Dim sFindChar As String = ChrW(lFindCharCode)
         xlsSheet(1, 1).Value = sFindChar
         '使用範囲全部を対象に検索・置換
         For lRow As Integer = 0 To xlsSheet.Rows.Count - 1
@@ -471,9 +470,8 @@ Friend Module ModuleProc
         sTarget = New String(" "c, 640)
 
         '検索結果文字列格納エリア
-        Dim ret As Long
         Dim ln As Integer
-        ret = GetPrivateProfileString(sSection, sKey, "", sTarget, 640, sFileFullName)
+        Call GetPrivateProfileString(sSection, sKey, "", sTarget, 640, sFileFullName)
         GetIniStr = DelApiNullChar(sTarget)  'ヌルキャラクタの削除
         '改行対応
         ln = InStr(GetIniStr, "\n")
