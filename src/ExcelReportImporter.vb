@@ -160,17 +160,17 @@ Public Class ExcelReportImporter
 
         xlsSheet = xlsBook.Sheets("費目")
 
-        Dim lRowMdb As Integer
-        Dim lDetailNo As Integer
-        Dim sStream32 As String
+        Dim lPageNo As Integer
+        Dim lLineNo As Integer
+        Dim sReference As String
         Dim ii As Integer
         Dim asWork1() As String
         Dim lWork As Integer
 
         With xlsSheet
             lRowExcelCount = .Rows.Count
-            lRowMdb = 1
-            lDetailNo = 1
+            lPageNo = 1
+            lLineNo = 1
 
             lRowExcel = 2
             ' Items are two-row pairs. Reading stops 3 rows before the end, or at the 共通仮設費 row,
@@ -216,17 +216,17 @@ Public Class ExcelReportImporter
                 asStream(25) = Trim(.Item(lRowExcel, 2).Text & " " & .Item(lRowExcel + 1, 2).Text) 'レベル４
                 asStream(26) = Trim(.Item(lRowExcel + 1, 3).Text)                                         '規格・単位
                 asStream(27) = ThatsNullNum(.Item(lRowExcel + 1, 5).Text)                                 '歩掛量
-                sStream32 = Replace(Trim(.Item(lRowExcel + 1, 12).Text), " ", "")                                    '内訳書No
+                sReference = Replace(Trim(.Item(lRowExcel + 1, 12).Text), " ", "")                                    '内訳書No
 
-                If sStream32 Like "第*号内訳書参照" Then
-                    sStream32 = GetNumInText(sStream32)
+                If sReference Like "第*号内訳書参照" Then
+                    sReference = GetNumInText(sReference)
 
-                    asStream(33) = sStream32
+                    asStream(33) = sReference
                     asStream(34) = genumReport.eDaika1
-                ElseIf sStream32 Like "第*号代価表参照" Then
+                ElseIf sReference Like "第*号代価表参照" Then
                     ' The number takes the base-1000 encoding of the price-table sheets, e.g.
                     ' "第3-2号代価表参照" gives 3002.
-                    asWork1 = Split(Mid(sStream32, 2, InStr(sStream32, "号") - 2), "-")
+                    asWork1 = Split(Mid(sReference, 2, InStr(sReference, "号") - 2), "-")
 
                     lWork = 0
                     For ii = UBound(asWork1) To 0 Step -1
@@ -244,20 +244,20 @@ Public Class ExcelReportImporter
                 asStream(35) = ""
 
                 ' Only pairs with a level-3 name are saved. Code-only pairs still advance
-                ' lDetailNo.
+                ' lLineNo.
                 If asStream(24) <> "" Then
                     '内訳書に追加
-                    Call SaveDBLineData(genumReport.eUtiwake, 1, lDetailNo, lRowMdb, asStream)
+                    Call SaveDBLineData(genumReport.eUtiwake, 1, lLineNo, lPageNo, asStream)
                 End If
 
-                lDetailNo = lDetailNo + 1
+                lLineNo = lLineNo + 1
                 lRowExcel = lRowExcel + 2
 
                 ' Pages are 32 rows. Rows 2 to 31 hold 15 two-row items, then the 4 header rows of
-                ' the next page are skipped (32 to 36). lRowMdb counts pages here and grows by one
+                ' the next page are skipped (32 to 36). lPageNo counts pages here and grows by one
                 ' at each break.
                 If lRowExcel Mod 32 = 0 Then
-                    lRowMdb = lRowMdb + 1
+                    lPageNo = lPageNo + 1
                     lRowExcel = lRowExcel + 4
                 End If
             End While
@@ -294,11 +294,11 @@ Public Class ExcelReportImporter
         Dim asStream(40) As String
 
         Dim ii As Integer
-        Dim lDetailNo As Integer
-        Dim lRowMdb As Integer
+        Dim lPageNo As Integer
+        Dim lLineNo As Integer
         Dim lReportNo As Integer
 
-        Dim sLevel3 As String
+        Dim sOldNum As String
         Dim sWork2 As String
         Dim asWork1() As String
         Dim lWork As Integer
@@ -314,10 +314,10 @@ Public Class ExcelReportImporter
         With xlsSheet
             lRowExcelCount = .Rows.Count
 
-            lDetailNo = 1
-            lRowMdb = 1
+            lPageNo = 1
+            lLineNo = 1
             lRowExcel = 0
-            sLevel3 = ""
+            sOldNum = ""
 
             'PdfStreamHeadから内訳Noを取得
 
@@ -360,14 +360,14 @@ Public Class ExcelReportImporter
                     asStream(27) = ThatsNullNum((.Item(lRowExcel + 3, 21).Text)) '歩掛量
                     asStream(33) = ThatsNullNum((.Item(lRowExcel, 2).Text))         '内訳No
 
-                    If sLevel3 = asStream(33) Then
-                        lDetailNo = lDetailNo + 1
+                    If sOldNum = asStream(33) Then
+                        lPageNo = lPageNo + 1
                     Else
-                        lDetailNo = lDetailNo + 1
+                        lPageNo = lPageNo + 1
                         lReportNo = lReportNo + 1
-                        lRowMdb = 1
-                        Call SaveDBLineData(genumReport.eDaika1, lReportNo, 0, lDetailNo, asStream)
-                        sLevel3 = asStream(33)
+                        lLineNo = 1
+                        Call SaveDBLineData(genumReport.eDaika1, lReportNo, 0, lPageNo, asStream)
+                        sOldNum = asStream(33)
                     End If
 
                     ' The title block is 6 rows, and item rows follow in pairs.
@@ -443,16 +443,16 @@ Public Class ExcelReportImporter
 
                 asStream(35) = .Item(lRowExcel, 20).Text
 
-                ' Blank rows are not saved, but lRowMdb still advances, so saved line numbers keep
+                ' Blank rows are not saved, but lLineNo still advances, so saved line numbers keep
                 ' their sheet position.
                 If (asStream(24) & asStream(25)) <> "" Then
                     If asStream(24) = "" Then
                         asStream(24) = sWork3
                     End If
-                    Call SaveDBLineData(genumReport.eDaika1, lReportNo, lRowMdb, lDetailNo, asStream)
+                    Call SaveDBLineData(genumReport.eDaika1, lReportNo, lLineNo, lPageNo, asStream)
                 End If
 
-                lRowMdb = lRowMdb + 1
+                lLineNo = lLineNo + 1
                 lRowExcel = lRowExcel + 2
             End While
 
@@ -487,16 +487,16 @@ Public Class ExcelReportImporter
         Dim asStream(40) As String
 
         Dim ii As Integer
-        Dim lDetailNo As Integer
-        Dim lRowMdb As Integer
+        Dim lPageNo As Integer
+        Dim lLineNo As Integer
         Dim lReportNo As Integer
 
-        Dim sLevel3 As String
+        Dim sOldNum As String
         Dim sWork2 As String
         Dim asWork1() As String
         Dim lWork As Integer
 
-        Dim bInPage As Boolean
+        Dim bSeekTitle As Boolean
         Dim sWork3 As String = ""
 
         On Error Resume Next
@@ -508,10 +508,10 @@ Public Class ExcelReportImporter
         With xlsSheet
             lRowExcelCount = .Rows.Count
 
-            lDetailNo = 1
-            lRowMdb = 1
+            lPageNo = 1
+            lLineNo = 1
             lRowExcel = 0
-            sLevel3 = ""
+            sOldNum = ""
 
             'PdfStreamHeadから内訳Noを取得
 
@@ -522,14 +522,14 @@ Public Class ExcelReportImporter
 
             'while-end whileで各ページのデータのみ巡回する
 
-            bInPage = True
+            bSeekTitle = True
             While (lRowExcel < lRowExcelCount - 1)
                 ' A 諸雑費 row ends a price table. Once that pair is stored, the rest of the page is
                 ' skipped by scanning forward to the next 代価表 title row.
                 If lRowExcel > 0 AndAlso Replace(.Item(lRowExcel - 1, 4).Text, " ", "") = "諸雑費" Then
-                    bInPage = True
+                    bSeekTitle = True
                 End If
-                If bInPage Then
+                If bSeekTitle Then
                     ' The loop variable is lRowExcel itself. After Exit For it points at the title
                     ' row, and when no title is found it equals lRowExcelCount, which ends the
                     ' sheet.
@@ -541,7 +541,7 @@ Public Class ExcelReportImporter
                     If lRowExcel >= lRowExcelCount Then
                         Exit While
                     End If
-                    bInPage = False
+                    bSeekTitle = False
                 End If
 
 
@@ -584,14 +584,14 @@ Public Class ExcelReportImporter
                     Next
                     asStream(33) = lWork
 
-                    If sLevel3 = asStream(33) Then
-                        lDetailNo = lDetailNo + 1
+                    If sOldNum = asStream(33) Then
+                        lPageNo = lPageNo + 1
                     Else
-                        lDetailNo = lDetailNo + 1
+                        lPageNo = lPageNo + 1
                         lReportNo = lReportNo + 1
-                        lRowMdb = 1
-                        Call SaveDBLineData(genumReport.eDaika2, lReportNo, 0, lDetailNo, asStream)
-                        sLevel3 = asStream(33)
+                        lLineNo = 1
+                        Call SaveDBLineData(genumReport.eDaika2, lReportNo, 0, lPageNo, asStream)
+                        sOldNum = asStream(33)
                     End If
 
                     lRowExcel = lRowExcel + 6
@@ -652,10 +652,10 @@ Public Class ExcelReportImporter
 
                 asStream(35) = .Item(lRowExcel, 20).Text
                 If (asStream(24) & asStream(25)) <> "" Then
-                    Call SaveDBLineData(genumReport.eDaika2, lReportNo, lRowMdb, lDetailNo, asStream)
+                    Call SaveDBLineData(genumReport.eDaika2, lReportNo, lLineNo, lPageNo, asStream)
                 End If
 
-                lRowMdb = lRowMdb + 1
+                lLineNo = lLineNo + 1
                 lRowExcel = lRowExcel + 2
             End While
 

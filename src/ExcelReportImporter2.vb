@@ -83,7 +83,7 @@ Public Class ExcelReportImporter2
         Dim lMsgStart As Integer
         Dim lMsgEnd As Integer
 
-        Dim lVal1 As Integer
+        Dim lResult As Integer
 
         ' Each sheet gets an equal share of the 0–100 progress range. With 3 sheets, Int(100 / 3)
         ' = 33, so the calls get 0–33, 33–66 and 66–100.
@@ -103,15 +103,15 @@ Public Class ExcelReportImporter2
         ' cell (3, 6), with spaces removed so a spaced-out title still matches.
         If sSheetName = "本工事" Then
 
-            lVal1 = XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsgStart, lMsgEnd)
+            lResult = XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsgStart, lMsgEnd)
 
         ElseIf Replace(xlsBook.Sheets(sSheetName)(3, 6).Text, " ", "") = "内訳書" Then
 
-            lVal1 = XlsToMdbUtiwake(xlsBook, sSheetName, "内訳書を読込中...", "3/4", lMsgStart, lMsgEnd)
+            lResult = XlsToMdbUtiwake(xlsBook, sSheetName, "内訳書を読込中...", "3/4", lMsgStart, lMsgEnd)
 
         ElseIf Replace(xlsBook.Sheets(sSheetName)(3, 6).Text, " ", "") = "単価表" Then
 
-            lVal1 = XlsToMdbDaika(xlsBook, sSheetName, "単価表を読込中...", "3/4", lMsgStart, lMsgEnd)
+            lResult = XlsToMdbDaika(xlsBook, sSheetName, "単価表を読込中...", "3/4", lMsgStart, lMsgEnd)
 
         End If
 
@@ -120,7 +120,7 @@ Public Class ExcelReportImporter2
         SetMdbStreamHeadUpperStand(genumReport.eDaika1)
 
         ' The branch result is Err.Number, so 0 means success; it stays 0 when no branch matched.
-        XlsToMdb = lVal1
+        XlsToMdb = lResult
 
         If Err.Number <> 0 Then
 
@@ -148,7 +148,7 @@ Public Class ExcelReportImporter2
         Dim xlsSheet As XLSheet
         Dim lRowCnt As Integer
         Dim lRowIndex As Integer
-        Dim lReportNo As Integer
+        Dim lPageNo As Integer
         Dim lLineNo As Integer
         Dim avString(40) As String
         Dim sValue1 As String
@@ -161,7 +161,7 @@ Public Class ExcelReportImporter2
         With xlsSheet
             lRowCnt = .Rows.Count
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             lRowIndex = 2
@@ -267,7 +267,7 @@ Public Class ExcelReportImporter2
                 ' Rows with no name in slot 24, such as blank rows and the 本工事費 heading, are
                 ' skipped.
                 If avString(24) <> "" Then
-                    SaveDBLineData(genumReport.eUtiwake, 1, lLineNo, lReportNo, avString)
+                    SaveDBLineData(genumReport.eUtiwake, 1, lLineNo, lPageNo, avString)
                 End If
 
                 ' The line number advances even when the row is not stored, so stored line numbers
@@ -281,7 +281,7 @@ Public Class ExcelReportImporter2
                 ' page starts and its 2 heading rows are skipped. Starting from 2, the items sit
                 ' at 2..38, then 42 becomes 44; the next page runs 44..80, then 84 becomes 86.
                 If lRowIndex Mod 42 = 0 Then
-                    lReportNo += 1
+                    lPageNo += 1
                     lRowIndex += 2
                 End If
 
@@ -321,11 +321,11 @@ Public Class ExcelReportImporter2
         Dim lRowCnt As Integer
         Dim lRowIndex As Integer
         Dim sValue1 As String
+        Dim lPageNo As Integer
         Dim lReportNo As Integer
-        Dim lReportStartNo As Integer
         Dim lLineNo As Integer
         Dim avString(40) As String
-        Dim sValue As String
+        Dim sOldNum As String
 
         gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
 
@@ -335,12 +335,12 @@ Public Class ExcelReportImporter2
         With xlsSheet
             lRowCnt = .Rows.Count
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
             lRowIndex = 3
 
-            sValue = ""
-            lReportStartNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum( _
+            sOldNum = ""
+            lReportNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum( _
             "SELECT MAX(ReportNo)" & _
             " FROM PdfStreamHead" & _
             " WHERE ReportId=" & genumReport.eMeisai))
@@ -348,8 +348,8 @@ Public Class ExcelReportImporter2
             ' MAX(ReportNo) is -1 when only the heading row from XlsToMdbInitType exists.
             ' Numbering then starts at 1, and later sheets continue after the highest number
             ' already stored.
-            If lReportStartNo = -1 Then
-                lReportStartNo = 0
+            If lReportNo = -1 Then
+                lReportNo = 0
             End If
 
 
@@ -414,15 +414,15 @@ Public Class ExcelReportImporter2
                         avString(33) = GetNumInText(Left(.Item(lRowIndex, 0).Text, InStr(.Item(lRowIndex, 0).Text, "号") - 1))
                     End If
 
-                    If sValue = avString(33) Then
-                        lReportNo += 1
+                    If sOldNum = avString(33) Then
+                        lPageNo += 1
 
                     Else
+                        lPageNo += 1
                         lReportNo += 1
-                        lReportStartNo += 1
                         lLineNo = 1
-                        SaveDBLineData(genumReport.eMeisai, lReportStartNo, 0, lReportNo, avString)
-                        sValue = avString(33)
+                        SaveDBLineData(genumReport.eMeisai, lReportNo, 0, lPageNo, avString)
+                        sOldNum = avString(33)
 
                     End If
 
@@ -501,7 +501,7 @@ Public Class ExcelReportImporter2
                         Select Case avString(24)
                             Case "", "計"
                             Case Else
-                                SaveDBLineData(genumReport.eMeisai, lReportStartNo, lLineNo, lReportNo, avString)
+                                SaveDBLineData(genumReport.eMeisai, lReportNo, lLineNo, lPageNo, avString)
                         End Select
 
                         lLineNo += 1
@@ -544,14 +544,13 @@ Public Class ExcelReportImporter2
         Dim xlsSheet As XLSheet
         Dim lRowCnt As Integer
         Dim lRowIndex As Integer
+        Dim lPageNo As Integer
         Dim lReportNo As Integer
-        Dim lReportStartNo As Integer
         Dim lLineNo As Integer
         Dim avString(40) As String
         Dim sValue1 As String
 
-        Dim bFlag As Boolean
-        Dim sValue As String
+        Dim sOldNum As String
 
         gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
 
@@ -561,21 +560,20 @@ Public Class ExcelReportImporter2
         With xlsSheet
             lRowCnt = .Rows.Count
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
             lRowIndex = 3
-            sValue = ""
+            sOldNum = ""
 
-            lReportStartNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum( _
+            lReportNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum( _
             "SELECT MAX(ReportNo)" & _
             " FROM PdfStreamHead" & _
             " WHERE ReportId=" & genumReport.eDaika1))
 
-            If lReportStartNo = -1 Then
-                lReportStartNo = 0
+            If lReportNo = -1 Then
+                lReportNo = 0
             End If
 
-            bFlag = True
 
             While lRowIndex < lRowCnt - 1
 
@@ -634,15 +632,15 @@ Public Class ExcelReportImporter2
                         avString(33) = GetNumInText(Left(.Item(lRowIndex, 0).Text, InStr(.Item(lRowIndex, 0).Text, "号") - 1))
                     End If
 
-                    If sValue = avString(33) Then
-                        lReportNo += 1
+                    If sOldNum = avString(33) Then
+                        lPageNo += 1
 
                     Else
+                        lPageNo += 1
                         lReportNo += 1
-                        lReportStartNo += 1
                         lLineNo = 1
-                        SaveDBLineData(genumReport.eDaika1, lReportStartNo, 0, lReportNo, avString)
-                        sValue = avString(33)
+                        SaveDBLineData(genumReport.eDaika1, lReportNo, 0, lPageNo, avString)
+                        sOldNum = avString(33)
 
                     End If
 
@@ -714,7 +712,7 @@ Public Class ExcelReportImporter2
                         End If
 
                         If avString(24) <> "" Then
-                            SaveDBLineData(genumReport.eDaika1, lReportStartNo, lLineNo, lReportNo, avString)
+                            SaveDBLineData(genumReport.eDaika1, lReportNo, lLineNo, lPageNo, avString)
                         End If
 
                         lLineNo += 1

@@ -73,7 +73,7 @@ Public Class WorkbookMdbConverter
     Public Function XlsToMdb(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sSheetName As String) As Integer
         On Error Resume Next
 
-        Dim sMsg2 As String
+        Dim sMsg1 As String
         Dim lMsgStart As Integer
         Dim lMsgEnd As Integer
 
@@ -96,18 +96,18 @@ Public Class WorkbookMdbConverter
         If sSheetName = "本工事" Then
             ' The main-works sheet is recognised by its name; other sheets are recognised by the
             ' title text in cell (3, 6) with spaces removed.
-            sMsg2 = "経費計算書を読込中..."
-            XlsToMdb = XlsToMdbKeihi(xlsBook, sMsg2, "3/4", lMsgStart, lMsgEnd)
+            sMsg1 = "経費計算書を読込中..."
+            XlsToMdb = XlsToMdbKeihi(xlsBook, sMsg1, "3/4", lMsgStart, lMsgEnd)
 
             '内訳書を読む
         ElseIf Replace(xlsBook.Sheets(sSheetName)(3, 6).Text, " ", "") = "内訳書" Then
-            sMsg2 = "内訳書を読込中..."
-            XlsToMdb = XlsToMdbUtiwake(xlsBook, sSheetName, sMsg2, "3/4", lMsgStart, lMsgEnd)
+            sMsg1 = "内訳書を読込中..."
+            XlsToMdb = XlsToMdbUtiwake(xlsBook, sSheetName, sMsg1, "3/4", lMsgStart, lMsgEnd)
 
             '日当を読む
         ElseIf Replace(xlsBook.Sheets(sSheetName)(3, 6).Text, " ", "") = "単価表" Then
-            sMsg2 = "単価表を読込中..."
-            XlsToMdb = XlsToMdbDaika(xlsBook, sSheetName, sMsg2, "3/4", lMsgStart, lMsgEnd)
+            sMsg1 = "単価表を読込中..."
+            XlsToMdb = XlsToMdbDaika(xlsBook, sSheetName, sMsg1, "3/4", lMsgStart, lMsgEnd)
         End If
 
         'Mdb用・ページヘッダー情報
@@ -139,9 +139,9 @@ Public Class WorkbookMdbConverter
 
             lMaxRow = .Rows.Count
 
-            Dim lLineNo As Integer, lReportNo As Integer
+            Dim lLineNo As Integer, lPageNo As Integer
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             i = 2
@@ -251,7 +251,7 @@ Public Class WorkbookMdbConverter
                     ' Only rows with a deepest-level name are saved, yet the line counter still
                     ' advances. Column 0 fills levels 22 to 24, column 1 fills 23 and 24, and
                     ' column 2 fills 24 alone.
-                    Call SaveDBLineData(genumReport.eUtiwake, 1, lLineNo, lReportNo, asData)
+                    Call SaveDBLineData(genumReport.eUtiwake, 1, lLineNo, lPageNo, asData)
                 End If
 
                 lLineNo = lLineNo + 1
@@ -262,7 +262,7 @@ Public Class WorkbookMdbConverter
                 ' therefore holds ten items; changing the start row or the stride breaks this
                 ' test.
                 If i Mod 42 = 0 Then
-                    lReportNo = lReportNo + 1
+                    lPageNo = lPageNo + 1
                     i = i + 2
                 End If
             Loop
@@ -294,9 +294,9 @@ Public Class WorkbookMdbConverter
 
             lMaxRow = .Rows.Count
 
-            Dim lLineNo As Integer, lReportNo As Integer
+            Dim lLineNo As Integer, lPageNo As Integer
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             i = 3
@@ -305,14 +305,14 @@ Public Class WorkbookMdbConverter
             sOldNum = ""
 
             '内訳書のレポートナンバーをとっておく
-            Dim reportno As Integer
-            reportno = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 5))
+            Dim lReportNo As Integer
+            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 5))
             ' MAX(ReportNo) can come back as -1 when the only rows for this report id are the
             ' format rows written by XlsToMdbInitType with ReportNo -1. Resetting to 0 makes the
             ' first new report number 1. Otherwise numbering continues from the highest ReportNo
             ' already stored for the id.
-            If reportno = -1 Then
-                reportno = 0
+            If lReportNo = -1 Then
+                lReportNo = 0
             End If
 
             Do While i < lMaxRow - 1
@@ -372,13 +372,13 @@ Public Class WorkbookMdbConverter
 
                     If sOldNum = asData(33) Then
                         '同一の内訳書№だった場合の処理
-                        lReportNo = lReportNo + 1
+                        lPageNo = lPageNo + 1
                     Else
                         '新しい内訳書№だった場合の処理
+                        lPageNo = lPageNo + 1
                         lReportNo = lReportNo + 1
-                        reportno = reportno + 1
                         lLineNo = 1
-                        Call SaveDBLineData(genumReport.eMeisai, reportno, 0, lReportNo, asData)
+                        Call SaveDBLineData(genumReport.eMeisai, lReportNo, 0, lPageNo, asData)
                         sOldNum = asData(33)
                     End If
 
@@ -448,7 +448,7 @@ Public Class WorkbookMdbConverter
                     Case "", "計"
                     Case Else
                         '品名  までもが空白の場合は行を作らない
-                        Call SaveDBLineData(genumReport.eMeisai, reportno, lLineNo, lReportNo, asData)
+                        Call SaveDBLineData(genumReport.eMeisai, lReportNo, lLineNo, lPageNo, asData)
                 End Select
 
                 lLineNo = lLineNo + 1
@@ -484,9 +484,9 @@ Public Class WorkbookMdbConverter
 
             lMaxRow = .Rows.Count
 
-            Dim lLineNo As Integer, lReportNo As Integer
+            Dim lLineNo As Integer, lPageNo As Integer
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             i = 3
@@ -495,17 +495,15 @@ Public Class WorkbookMdbConverter
             sOldNum = ""
 
             '単価表のレポートナンバーをとっておく
-            Dim reportno As Integer
-            reportno = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 6))
-            If reportno = -1 Then
-                reportno = 0
+            Dim lReportNo As Integer
+            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 6))
+            If lReportNo = -1 Then
+                lReportNo = 0
             End If
 
             '単価表どうしの間の区切りは１行空いてあり、そこから約６行くらいが単価表当りの項目。２行目に摘要があるので先頭、の行を捜し、先頭のデータを取得する。
 
-            Dim bFirst As Boolean
 
-            bFirst = True
 
             Do While i < lMaxRow - 1
                 ' A miscellaneous-cost row also closes a unit-price block, not only the total row.
@@ -563,13 +561,13 @@ Public Class WorkbookMdbConverter
 
                     If sOldNum = asData(33) Then
                         '同一の単価№だった場合の処理
-                        lReportNo = lReportNo + 1
+                        lPageNo = lPageNo + 1
                     Else
                         '新しい単価№だった場合の処理
+                        lPageNo = lPageNo + 1
                         lReportNo = lReportNo + 1
-                        reportno = reportno + 1
                         lLineNo = 1
-                        Call SaveDBLineData(genumReport.eDaika1, reportno, 0, lReportNo, asData)
+                        Call SaveDBLineData(genumReport.eDaika1, lReportNo, 0, lPageNo, asData)
                         sOldNum = asData(33)
                     End If
 
@@ -633,7 +631,7 @@ Public Class WorkbookMdbConverter
                 End If
 
                 If asData(24) <> "" Then
-                    Call SaveDBLineData(genumReport.eDaika1, reportno, lLineNo, lReportNo, asData)
+                    Call SaveDBLineData(genumReport.eDaika1, lReportNo, lLineNo, lPageNo, asData)
                 End If
 
                 lLineNo = lLineNo + 1

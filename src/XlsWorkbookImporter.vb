@@ -154,10 +154,10 @@ Public Class XlsWorkbookImporter
 
         Dim lRowIdx As Integer
         Dim lRowCnt As Integer
-        Dim lReportNo As Integer
+        Dim lPageNo As Integer
         Dim lLineNo As Integer
         Dim sDaika1(40) As String
-        Dim Col As genumCol
+        Dim eCol As genumCol
         Dim lItemIdx As Integer
         Dim sText As String
         Dim sItemInText As String
@@ -165,9 +165,9 @@ Public Class XlsWorkbookImporter
         Dim lLevel As Integer
         Dim lItemMax As Integer
 
-        Dim bFirstFlag As Boolean
-        Dim bKoushuFlag As Boolean
-        Dim bTempFlag As Boolean
+        Dim bData As Boolean
+        Dim bResumeData As Boolean
+        Dim bBodyTop As Boolean
 
         With xlsSheet
             lRowCnt = .Rows.Count
@@ -192,24 +192,24 @@ Public Class XlsWorkbookImporter
             ' 9, 7, 5, 3 and 1 spaces, the same as the detail sheet.
             If lItemMax < 7 Then lItemMax = 7
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             ' 1.工種、種別、細別のレベル、名称を取り出し、対応するカラムへセット
             lRowIdx = 3
-            bFirstFlag = True
-            bTempFlag = True
+            bData = True
+            bBodyTop = True
 
             While lRowIdx < lRowCnt
                 ' 工事費計の文字が出ていれば以降の行は表示しない
                 If InStr(.Item(lRowIdx, 0).Text, "   直接工事費計") > 0 Then
-                    bFirstFlag = False
+                    bData = False
                 ElseIf InStr(.Item(lRowIdx, 0).Text, "   工事費計") > 0 Then
-                    bKoushuFlag = True
-                    bTempFlag = True
+                    bResumeData = True
+                    bBodyTop = True
                 End If
 
-                If bFirstFlag Then
+                If bData Then
                     ' The buffer is cleared for every row so nothing carries over. Columns 18, 19
                     ' and 27 to 34 default to "0" rather than empty.
                     Call Array.Clear(sDaika1, 0, sDaika1.Length)
@@ -338,23 +338,23 @@ Public Class XlsWorkbookImporter
                             ' LineNo counts the visited rows across the whole sheet and is never
                             ' reset here. ReportNo is always 1.
                             gclsDbWork.AddData("LineNo", lLineNo)
-                            gclsDbWork.AddData("PageNo", lReportNo)
+                            gclsDbWork.AddData("PageNo", lPageNo)
                             ' Column eUnit is written as read. Every other column is trimmed and
                             ' has its double spaces collapsed.
-                            For Col = genumCol.eMusi To 39
-                                If Col = genumCol.eUnit Then
-                                    gclsDbWork.AddData(gsColName(Col), sDaika1(Col))
+                            For eCol = genumCol.eMusi To 39
+                                If eCol = genumCol.eUnit Then
+                                    gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
                                 Else
-                                    gclsDbWork.AddData(gsColName(Col), DeleteDoubleSpace(Trim(sDaika1(Col))))
+                                    gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
                                 End If
                             Next
                             ' BodyDelimiter goes on the first record written at the start and on
-                            ' the first written after each construction-cost total. bTempFlag
+                            ' the first written after each construction-cost total. bBodyTop
                             ' clears only when a record is actually written, so skipped rows do
                             ' not use up the mark.
-                            If bTempFlag Then
+                            If bBodyTop Then
                                 gclsDbWork.AddData("BodyDelimiter", 1)
-                                bTempFlag = False
+                                bBodyTop = False
                             End If
                             gclsDbWork.AddUpdate()
 
@@ -368,15 +368,15 @@ Public Class XlsWorkbookImporter
                 ' so the next page's heading rows 13 to 15 are never read, reading resumes at 16 and
                 ' the page number goes up. LineNo does not count the skipped rows.
                 If lRowIdx Mod 13 = 0 Then
-                    lReportNo = lReportNo + 1
+                    lPageNo = lPageNo + 1
                     lRowIdx = lRowIdx + 3
                     ' プログレスメーター表示
                     gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowIdx / lRowCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
                 End If
 
-                If bKoushuFlag Then
-                    bFirstFlag = True
-                    bKoushuFlag = False
+                If bResumeData Then
+                    bData = True
+                    bResumeData = False
                 End If
             End While
 
@@ -413,12 +413,12 @@ Public Class XlsWorkbookImporter
 
         Dim lRowIdx As Integer
         Dim lRowCnt As Integer
-        Dim lReportNo As Integer
+        Dim lPageNo As Integer
         Dim lLineNo As Integer
         Dim sDaika1(40) As String
-        Dim Col As genumCol
+        Dim eCol As genumCol
         Dim lItemIdx As Integer
-        Dim lCompNo As Integer
+        Dim lReportNo As Integer
         Dim sKeisanKiji As String
         Dim sItemInText As String
         Dim sTextInLine() As String
@@ -428,13 +428,13 @@ Public Class XlsWorkbookImporter
         With xlsSheet
             lRowCnt = .Rows.Count
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             ' 1.工種、種別、細別のレベル、名称を取り出し、対応するカラムへセット
             lRowIdx = 0
             sKeisanKiji = ""
-            lCompNo = 0
+            lReportNo = 0
             While lRowIdx < lRowCnt
 
                 ' A total row in column 0 ends the statement, and reading jumps to the top row of
@@ -497,21 +497,21 @@ Public Class XlsWorkbookImporter
                     ' 同一明細書の行であれば行番号を採番してテーブルへ追加
                     ' 違うなら行番号をリセット、明細書番号を採番してテーブルへ追加
                     If sKeisanKiji = sDaika1(33) Then
-                        lReportNo = lReportNo + 1
+                        lPageNo = lPageNo + 1
                     Else
+                        lPageNo = lPageNo + 1
                         lReportNo = lReportNo + 1
-                        lCompNo = lCompNo + 1
                         lLineNo = 1
                         gclsDbWork.AddNew("PdfStreamHead")
                         gclsDbWork.AddData("ReportId", genumReport.eMeisai)
-                        gclsDbWork.AddData("ReportNo", lCompNo)
+                        gclsDbWork.AddData("ReportNo", lReportNo)
                         gclsDbWork.AddData("LineNo", 0)
-                        gclsDbWork.AddData("PageNo", lReportNo)
-                        For Col = genumCol.eMusi To 39
-                            If Col = genumCol.eUnit Then
-                                gclsDbWork.AddData(gsColName(Col), sDaika1(Col))
+                        gclsDbWork.AddData("PageNo", lPageNo)
+                        For eCol = genumCol.eMusi To 39
+                            If eCol = genumCol.eUnit Then
+                                gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
                             Else
-                                gclsDbWork.AddData(gsColName(Col), DeleteDoubleSpace(Trim(sDaika1(Col))))
+                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
                             End If
                         Next
                         gclsDbWork.AddUpdate()
@@ -639,14 +639,14 @@ Public Class XlsWorkbookImporter
 
                     gclsDbWork.AddNew("PdfStreamHead")
                     gclsDbWork.AddData("ReportId", genumReport.eMeisai)
-                    gclsDbWork.AddData("ReportNo", lCompNo)
+                    gclsDbWork.AddData("ReportNo", lReportNo)
                     gclsDbWork.AddData("LineNo", lLineNo)
-                    gclsDbWork.AddData("PageNo", lReportNo)
-                    For Col = genumCol.eMusi To 39
-                        If Col = genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(Col), sDaika1(Col))
+                    gclsDbWork.AddData("PageNo", lPageNo)
+                    For eCol = genumCol.eMusi To 39
+                        If eCol = genumCol.eUnit Then
+                            gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
                         Else
-                            gclsDbWork.AddData(gsColName(Col), DeleteDoubleSpace(Trim(sDaika1(Col))))
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
                         End If
                     Next
                     gclsDbWork.AddUpdate()
@@ -656,7 +656,7 @@ Public Class XlsWorkbookImporter
                 lLineNo = lLineNo + 1
                 lRowIdx = lRowIdx + 1
                 If lRowIdx Mod 13 = 0 Then
-                    lReportNo = lReportNo + 1
+                    lPageNo = lPageNo + 1
                     lRowIdx = lRowIdx + 3
                     ' プログレスメーター表示
                     gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowIdx / lRowCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
@@ -694,12 +694,12 @@ Public Class XlsWorkbookImporter
 
         Dim lRowIdx As Integer
         Dim lRowCnt As Integer
-        Dim lReportNo As Integer
+        Dim lPageNo As Integer
         Dim lLineNo As Integer
         Dim sDaika1(40) As String
-        Dim Col As genumCol
+        Dim eCol As genumCol
         Dim lItemIdx As Integer
-        Dim lCompNo As Integer
+        Dim lReportNo As Integer
         Dim sKeisanKiji As String
         Dim sItemInText As String
         Dim sTextInLine() As String
@@ -709,13 +709,13 @@ Public Class XlsWorkbookImporter
         With xlsSheet
             lRowCnt = .Rows.Count
 
-            lReportNo = 1
+            lPageNo = 1
             lLineNo = 1
 
             ' 1.工種、種別、細別のレベル、名称を取り出し、対応するカラムへセット
             lRowIdx = 0
             sKeisanKiji = ""
-            lCompNo = 0
+            lReportNo = 0
             While lRowIdx < lRowCnt
 
                 ' A total or per-unit row ends the unit-price table, and reading jumps to the next
@@ -768,13 +768,10 @@ Public Class XlsWorkbookImporter
 
                     sDaika1(24) = Trim(xlsSheet.Item(lRowIdx, 2).Text)
 
-                    Dim tempString As String
+                    ' 摘要
                     ' The description keeps its line breaks, which are turned from LF into the
                     ' CRLF used between name and spec elsewhere.
-                    tempString = TrimMultiline(xlsSheet.Item(lRowIdx, 4).Text)
-
-                    ' 摘要
-                    sDaika1(25) = Replace(tempString, vbLf, vbCrLf)
+                    sDaika1(25) = Replace(TrimMultiline(xlsSheet.Item(lRowIdx, 4).Text), vbLf, vbCrLf)
 
                     ' Column 6 holds "quantity unit当り". Padding to three tokens keeps index 1
                     ' valid when the unit is missing.
@@ -798,22 +795,22 @@ Public Class XlsWorkbookImporter
                     ' 同一明細書の行であれば行番号を採番してテーブルへ追加
                     ' 違うなら行番号をリセット、明細書番号を採番してテーブルへ追加
                     If sKeisanKiji = sDaika1(33) Then
-                        lReportNo = lReportNo + 1
+                        lPageNo = lPageNo + 1
                     Else
+                        lPageNo = lPageNo + 1
                         lReportNo = lReportNo + 1
-                        lCompNo = lCompNo + 1
                         lLineNo = 1
 
                         gclsDbWork.AddNew("PdfStreamHead")
                         gclsDbWork.AddData("ReportId", genumReport.eDaika1)
-                        gclsDbWork.AddData("ReportNo", lCompNo)
+                        gclsDbWork.AddData("ReportNo", lReportNo)
                         gclsDbWork.AddData("LineNo", 0)
-                        gclsDbWork.AddData("PageNo", lReportNo)
-                        For Col = genumCol.eMusi To 39
-                            If Col = genumCol.eUnit Then
-                                gclsDbWork.AddData(gsColName(Col), sDaika1(Col))
+                        gclsDbWork.AddData("PageNo", lPageNo)
+                        For eCol = genumCol.eMusi To 39
+                            If eCol = genumCol.eUnit Then
+                                gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
                             Else
-                                gclsDbWork.AddData(gsColName(Col), DeleteDoubleSpace(Trim(sDaika1(Col))))
+                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
                             End If
                         Next
                         gclsDbWork.AddUpdate()
@@ -926,14 +923,14 @@ Public Class XlsWorkbookImporter
                 If lLevel >= 0 And lLevel <= 4 Then
                     gclsDbWork.AddNew("PdfStreamHead")
                     gclsDbWork.AddData("ReportId", genumReport.eDaika1)
-                    gclsDbWork.AddData("ReportNo", lCompNo)
+                    gclsDbWork.AddData("ReportNo", lReportNo)
                     gclsDbWork.AddData("LineNo", lLineNo)
-                    gclsDbWork.AddData("PageNo", lReportNo)
-                    For Col = genumCol.eMusi To 39
-                        If Col = genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(Col), sDaika1(Col))
+                    gclsDbWork.AddData("PageNo", lPageNo)
+                    For eCol = genumCol.eMusi To 39
+                        If eCol = genumCol.eUnit Then
+                            gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
                         Else
-                            gclsDbWork.AddData(gsColName(Col), DeleteDoubleSpace(Trim(sDaika1(Col))))
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
                         End If
                     Next
                     gclsDbWork.AddUpdate()
@@ -944,7 +941,7 @@ Public Class XlsWorkbookImporter
                 ' Unlike the other readers, no progress update happens at page steps. Progress
                 ' moves only on heading rows.
                 If lRowIdx Mod 13 = 0 Then
-                    lReportNo = lReportNo + 1
+                    lPageNo = lPageNo + 1
                     lRowIdx = lRowIdx + 3
                 End If
 
