@@ -120,18 +120,18 @@ Public Function XlsToMdb(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sSheetName 
     ReplaceNotReadUnicode(xlsBook.Sheets(sSheetName), &H2113, "L")
 
     '1シートのプログレス%計算
-    Dim lMsg As Integer
-    Dim lMsg1 As Integer
+    Dim lMsgStart As Integer
+    Dim lMsgEnd As Integer
 
     ' Each sheet gets an equal share of 0 to 100. With 3 sheets, Int(100/3) = 33, so the first
     ' call covers 0 to 33, the second 33 to 66 and the third 66 to 99. The end is set to 100 only
     ' when the counter already equals the sheet count.
-    lMsg = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
+    lMsgStart = Int(100 / xlsBook.Sheets.Count) * mlCalcSheetCount
 
     If mlCalcSheetCount = xlsBook.Sheets.Count Then
-        lMsg1 = 100
+        lMsgEnd = 100
     Else
-        lMsg1 = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)
+        lMsgEnd = Int(100 / xlsBook.Sheets.Count) * (mlCalcSheetCount + 1)
     End If
 
     ' The counter belongs to the instance and is reset only in the constructor, so each book needs
@@ -140,12 +140,12 @@ Public Function XlsToMdb(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sSheetName 
 
     '読込関数へ
     If sSheetName = "経費計算" Then
-        lRetc = XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsg, lMsg1)
+        lRetc = XlsToMdbKeihi(xlsBook, "経費計算書を読込中...", "3/4", lMsgStart, lMsgEnd)
     Else
         If sSheetName = "内訳書" Then
-            lRetc = XlsToMdbUtiwake(xlsBook, "内訳書を読込中...", "3/4", lMsg, lMsg1)
+            lRetc = XlsToMdbUtiwake(xlsBook, "内訳書を読込中...", "3/4", lMsgStart, lMsgEnd)
         Else
-            lRetc = XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsg, lMsg1)
+            lRetc = XlsToMdbDaika(xlsBook, sSheetName, "代価表を読込中...", "3/4", lMsgStart, lMsgEnd)
         End If
     End If
 
@@ -180,19 +180,19 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
     Dim xlsSheet As C1.C1Excel.XLSheet
 
     '変数定義
-    Dim lXlsPage As Integer
+    Dim lRowExcel As Integer
     Dim lRows As Integer
 
     Dim aryItem(40) As String
 
-    Dim eumuiCol As genumCol
-    Dim lMusi As Integer
+    Dim eCol As genumCol
+    Dim lMitPage As Integer
     Dim lMitSub As Integer
     Dim sMitumori As String
 
-    Dim strAryRenban() As String
-    Dim i21 As Integer
-    Dim o1 As Integer
+    Dim asRenban() As String
+    Dim ii As Integer
+    Dim lWork As Integer
 
     '進捗
     gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
@@ -203,17 +203,17 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
     With xlsSheet
         lRows = .Rows.Count
 
-        lMusi = 1
+        lMitPage = 1
         lMitSub = 1
 
-        lXlsPage = 3
+        lRowExcel = 3
         ' Entries are two rows each, starting at row 3. Reading stops at the end of the sheet or
         ' at the first pair whose column 2 contains 共通仮設費. Spaces are removed before the check, so
         ' a spaced-out heading still matches.
-        Do While lXlsPage < lRows
+        Do While lRowExcel < lRows
 
             'レイアウト
-            If InStr(Replace(.Item(lXlsPage, 2).Text & .Item(lXlsPage + 1, 2).Text, " ", ""),
+            If InStr(Replace(.Item(lRowExcel, 2).Text & .Item(lRowExcel + 1, 2).Text, " ", ""),
                      "共通仮設費") > 0 Then
                 GoTo word_end
             End If
@@ -237,11 +237,11 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
 
             ' When column 1 has text, it goes to item 21 and column 2 is not read. Only pairs with
             ' item 24 are stored, so such pairs never produce a record.
-            If .Item(lXlsPage, 1).Text & .Item(lXlsPage + 1, 1).Text <> "" Then
-                aryItem(21) = Trim(.Item(lXlsPage, 1).Text & " " & .Item(lXlsPage + 1, 1).Text)
+            If .Item(lRowExcel, 1).Text & .Item(lRowExcel + 1, 1).Text <> "" Then
+                aryItem(21) = Trim(.Item(lRowExcel, 1).Text & " " & .Item(lRowExcel + 1, 1).Text)
             Else
-                If .Item(lXlsPage, 2).Text & .Item(lXlsPage + 1, 2).Text <> "" Then
-                    aryItem(24) = Trim(.Item(lXlsPage, 2).Text & " " & .Item(lXlsPage + 1, 2).Text)
+                If .Item(lRowExcel, 2).Text & .Item(lRowExcel + 1, 2).Text <> "" Then
+                    aryItem(24) = Trim(.Item(lRowExcel, 2).Text & " " & .Item(lRowExcel + 1, 2).Text)
                 End If
             End If
 
@@ -252,14 +252,14 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
 
             End Select
 
-            aryItem(25) = Trim(.Item(lXlsPage, 3).Text & " " & .Item(lXlsPage + 1, 3).Text)
+            aryItem(25) = Trim(.Item(lRowExcel, 3).Text & " " & .Item(lRowExcel + 1, 3).Text)
 
-            aryItem(26) = Trim(.Item(lXlsPage + 1, 4).Text)
+            aryItem(26) = Trim(.Item(lRowExcel + 1, 4).Text)
 
-            aryItem(27) = CType(ThatsNullNum(.Item(lXlsPage + 1, 6).Text), String)
+            aryItem(27) = CType(ThatsNullNum(.Item(lRowExcel + 1, 6).Text), String)
 
             '参照内訳書
-            sMitumori = Trim(.Item(lXlsPage + 1, 15).Text)
+            sMitumori = Trim(.Item(lRowExcel + 1, 15).Text)
             ' Column 15 names the referenced sheet, and * accepts any text between 第 and 号. A
             ' 代価表 number is coded as the 代価表 headings are, e.g. "第3-12号代価表" gives 312.
             If sMitumori Like "第*号内訳書" Then
@@ -268,23 +268,23 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
                 aryItem(34) = CType(6, String)
             Else
                 If sMitumori Like "第*号代価表" Then
-                    strAryRenban = Split(Mid(sMitumori, 2, InStr(sMitumori, "号") - 2), "-")
-                    o1 = 0
-                    For i21 = UBound(strAryRenban) To 0 Step -1
-                        If IsNumeric(strAryRenban(i21)) Then
-                            o1 = o1 + (CType(ThatsNullNum(strAryRenban(i21)), Double) * (100 ^ Math.Abs(i21 - UBound(strAryRenban))))
+                    asRenban = Split(Mid(sMitumori, 2, InStr(sMitumori, "号") - 2), "-")
+                    lWork = 0
+                    For ii = UBound(asRenban) To 0 Step -1
+                        If IsNumeric(asRenban(ii)) Then
+                            lWork = lWork + (CType(ThatsNullNum(asRenban(ii)), Double) * (100 ^ Math.Abs(ii - UBound(asRenban))))
                         Else
-                            Select Case strAryRenban(i21)
+                            Select Case asRenban(ii)
                                 Case "A"
-                                    o1 = o1 + 10000
+                                    lWork = lWork + 10000
                                 Case "B"
-                                    o1 = o1 + 20000
+                                    lWork = lWork + 20000
                                 Case "C"
-                                    o1 = o1 + 30000
+                                    lWork = lWork + 30000
                             End Select
                         End If
                     Next
-                    aryItem(33) = CType(o1, String)
+                    aryItem(33) = CType(lWork, String)
                     aryItem(34) = CType(7, String)
                 End If
             End If
@@ -298,16 +298,16 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
                 ' pairs that are not stored.
                 gclsDbWork.AddData("ReportNo", 1)
                 gclsDbWork.AddData("LineNo", lMitSub)
-                gclsDbWork.AddData("PageNo", lMusi)
+                gclsDbWork.AddData("PageNo", lMitPage)
 
                 ' aryItem is indexed by enum value from eMusi through eUtiwakeKu3, so those values
                 ' must stay within 0 to 40. Only eUnit is stored as read; every other column goes
                 ' through Trim and DeleteDoubleSpace.
-                For eumuiCol = genumCol.eMusi To genumCol.eUtiwakeKu3
-                    If eumuiCol = genumCol.eUnit Then
-                        gclsDbWork.AddData(gsColName(eumuiCol), aryItem(eumuiCol))
+                For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                    If eCol = genumCol.eUnit Then
+                        gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                     Else
-                        gclsDbWork.AddData(gsColName(eumuiCol), DeleteDoubleSpace(Trim(aryItem(eumuiCol))))
+                        gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(aryItem(eCol))))
                     End If
                 Next
 
@@ -315,13 +315,13 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
             End If
 
             lMitSub = lMitSub + 1
-            lXlsPage = lXlsPage + 2
+            lRowExcel = lRowExcel + 2
 
             ' 32-row pages whose items start at row 3: the pair at row 29 is a page's last, and
             ' row 31 steps on to row 35, row 3 of the next page.
-            If (lXlsPage + 1) Mod 32 = 0 Then
-                lMusi = lMusi + 1
-                lXlsPage = lXlsPage + 4
+            If (lRowExcel + 1) Mod 32 = 0 Then
+                lMitPage = lMitPage + 1
+                lRowExcel = lRowExcel + 4
             End If
 
         Loop
@@ -360,22 +360,22 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
     Dim xlsSheet As C1.C1Excel.XLSheet
 
     '変数定義
-    Dim lXlsPage As Integer
+    Dim lRowExcel As Integer
     Dim lRows As Integer
     Dim lMitPage As Integer
 
     Dim aryItem(40) As String
 
-    Dim lKan As Integer
-    Dim eumuiCol As genumCol
+    Dim lReportNo As Integer
+    Dim eCol As genumCol
     Dim lMitSub As Integer
 
     Dim sBefore As String
 
     Dim sNo As String
 
-    Dim strAryRenban() As String
-    Dim i21 As Integer
+    Dim asRenban() As String
+    Dim ii As Integer
 
     '進捗
     gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
@@ -388,16 +388,16 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
 
         lMitPage = 1
         lMitSub = 1
-        lXlsPage = 0
+        lRowExcel = 0
         sBefore = ""
 
-        lKan = 0
-        Do While lXlsPage < lRows
+        lReportNo = 0
+        Do While lRowExcel < lRows
 
             ' The 42-row page layout is the same as on the unit-price sheets. Here the report
             ' number is taken through ThatsNullNum without the hyphen encoding, and the kind is 6.
-            If lXlsPage Mod 42 = 0 Then
-                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
+            If lRowExcel Mod 42 = 0 Then
+                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowExcel / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                 '配列のクリア
                 Array.Clear(aryItem, 0, aryItem.Length)
@@ -416,32 +416,32 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
                 aryItem(33) = "0"
                 aryItem(34) = CType(6, String)
 
-                aryItem(24) = .Item(lXlsPage + 2, 1).Text
-                aryItem(26) = .Item(lXlsPage + 4, 19).Text
+                aryItem(24) = .Item(lRowExcel + 2, 1).Text
+                aryItem(26) = .Item(lRowExcel + 4, 19).Text
 
-                aryItem(27) = CType(ThatsNullNum(.Item(lXlsPage + 4, 18).Text), String)
+                aryItem(27) = CType(ThatsNullNum(.Item(lRowExcel + 4, 18).Text), String)
 
-                aryItem(33) = CType(ThatsNullNum(.Item(lXlsPage + 0, 3).Text), String)
+                aryItem(33) = CType(ThatsNullNum(.Item(lRowExcel + 0, 3).Text), String)
 
                 If sBefore = aryItem(33) Then
                     lMitPage = lMitPage + 1
                 Else
                     lMitPage = lMitPage + 1
 
-                    lKan = lKan + 1
+                    lReportNo = lReportNo + 1
                     lMitSub = 1
 
                     gclsDbWork.AddNew("PdfStreamHead")
                     gclsDbWork.AddData("ReportId", genumReport.eDaika1)
-                    gclsDbWork.AddData("ReportNo", lKan)
+                    gclsDbWork.AddData("ReportNo", lReportNo)
                     gclsDbWork.AddData("LineNo", 0)
                     gclsDbWork.AddData("PageNo", lMitPage)
 
-                    For eumuiCol = genumCol.eMusi To genumCol.eUtiwakeKu3
-                        If eumuiCol = genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(eumuiCol), aryItem(eumuiCol))
+                    For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                        If eCol = genumCol.eUnit Then
+                            gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                         Else
-                            gclsDbWork.AddData(gsColName(eumuiCol), DeleteDoubleSpace(Trim(aryItem(eumuiCol))))
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(aryItem(eCol))))
                         End If
                     Next
 
@@ -451,7 +451,7 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
                 End If
 
                 ' Skipping the 7 heading rows lets this same pass read the first detail pair.
-                lXlsPage = lXlsPage + 7
+                lRowExcel = lRowExcel + 7
 
             End If
 
@@ -471,45 +471,45 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
 
             aryItem(33) = "0"
             aryItem(34) = "0"
-            aryItem(24) = Trim(.Item(lXlsPage, 3).Text & " " & .Item(lXlsPage + 1, 3).Text)
-            aryItem(25) = Trim(.Item(lXlsPage, 5).Text & " " & .Item(lXlsPage + 1, 5).Text)
+            aryItem(24) = Trim(.Item(lRowExcel, 3).Text & " " & .Item(lRowExcel + 1, 3).Text)
+            aryItem(25) = Trim(.Item(lRowExcel, 5).Text & " " & .Item(lRowExcel + 1, 5).Text)
 
-            aryItem(26) = Trim(.Item(lXlsPage + 1, 8).Text)
-            aryItem(27) = CType(ThatsNullNum(.Item(lXlsPage + 1, 10).Text), String)
+            aryItem(26) = Trim(.Item(lRowExcel + 1, 8).Text)
+            aryItem(27) = CType(ThatsNullNum(.Item(lRowExcel + 1, 10).Text), String)
 
             'issues:e2558 エクセルの空白が原因で対象行にコード付けがされていないので
             'すべての行に振られていないコードを消しておく。
-            Select Case Trim(.Item(lXlsPage + 1, 21).Text)
+            Select Case Trim(.Item(lRowExcel + 1, 21).Text)
                 Case "号内訳書"
-                    sNo = CType(GetNumInText(.Item(lXlsPage + 1, 19).Text), String)
+                    sNo = CType(GetNumInText(.Item(lRowExcel + 1, 19).Text), String)
 
                     aryItem(33) = sNo
                     aryItem(34) = CType(6, String)
                 Case "号代価表"
-                    strAryRenban = Split(Trim(.Item(lXlsPage + 1, 19).Text), "-")
+                    asRenban = Split(Trim(.Item(lRowExcel + 1, 19).Text), "-")
 
-                    Dim o1 As Integer
-                    o1 = 0
-                    For i21 = UBound(strAryRenban) To 0 Step -1
-                        If IsNumeric(strAryRenban(i21)) Then
+                    Dim lWork As Integer
+                    lWork = 0
+                    For ii = UBound(asRenban) To 0 Step -1
+                        If IsNumeric(asRenban(ii)) Then
                             ' Each hyphen part is weighted by 100 raised to its distance from the
                             ' last part, and A, B or C adds 10000, 20000 or 30000 wherever it
                             ' stands. For example, "3-12" gives 3*100 + 12 = 312 and "A-3-12"
                             ' gives 10312. Numeric parts must stay below 100 so that neighbouring
                             ' parts do not run into each other.
-                            o1 = o1 + (CType(ThatsNullNum(strAryRenban(i21)), Double) * (100 ^ Math.Abs(i21 - UBound(strAryRenban))))
+                            lWork = lWork + (CType(ThatsNullNum(asRenban(ii)), Double) * (100 ^ Math.Abs(ii - UBound(asRenban))))
                         Else
-                            Select Case strAryRenban(i21)
+                            Select Case asRenban(ii)
                                 Case "A"
-                                    o1 = o1 + 10000
+                                    lWork = lWork + 10000
                                 Case "B"
-                                    o1 = o1 + 20000
+                                    lWork = lWork + 20000
                                 Case "C"
-                                    o1 = o1 + 30000
+                                    lWork = lWork + 30000
                             End Select
                         End If
                     Next
-                    aryItem(33) = CType(o1, String)
+                    aryItem(33) = CType(lWork, String)
                     aryItem(34) = CType(7, String)
 
 
@@ -519,7 +519,7 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
 
             ' The upper row's column 21 is stored as item 35, separately from the kind that was
             ' read from the lower row.
-            aryItem(35) = .Item(lXlsPage, 21).Text
+            aryItem(35) = .Item(lRowExcel, 21).Text
 
             ' A pair is stored only when column 3 or 5 has text. Blank pairs still advance
             ' lMitSub, so LineNo can have gaps.
@@ -527,15 +527,15 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
 
                 gclsDbWork.AddNew("PdfStreamHead")
                 gclsDbWork.AddData("ReportId", genumReport.eDaika1)
-                gclsDbWork.AddData("ReportNo", lKan)
+                gclsDbWork.AddData("ReportNo", lReportNo)
                 gclsDbWork.AddData("LineNo", lMitSub)
                 gclsDbWork.AddData("PageNo", lMitPage)
 
-                For eumuiCol = genumCol.eMusi To genumCol.eUtiwakeKu3
-                    If eumuiCol = genumCol.eUnit Then
-                        gclsDbWork.AddData(gsColName(eumuiCol), aryItem(eumuiCol))
+                For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                    If eCol = genumCol.eUnit Then
+                        gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                     Else
-                        gclsDbWork.AddData(gsColName(eumuiCol), DeleteDoubleSpace(Trim(aryItem(eumuiCol))))
+                        gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(aryItem(eCol))))
                     End If
                 Next
 
@@ -543,13 +543,13 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
             End If
 
             lMitSub = lMitSub + 1
-            lXlsPage = lXlsPage + 2
+            lRowExcel = lRowExcel + 2
             ' Detail pairs sit on rows 7, 9 and so on up to 39. After row 39 the offset is 41, and
             ' one more row reaches the next page at 42. That gives 17 detail pairs per page. The
             ' page number is raised at the next page's heading.
-            If lXlsPage Mod 42 = 41 Then
-                lXlsPage = lXlsPage + 1
-                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
+            If lRowExcel Mod 42 = 41 Then
+                lRowExcel = lRowExcel + 1
+                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowExcel / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
             End If
 
         Loop
@@ -591,22 +591,22 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
     Dim xlsSheet As C1.C1Excel.XLSheet
 
     '変数定義
-    Dim lXlsPage As Integer
+    Dim lRowExcel As Integer
     Dim lRows As Integer
     Dim lMitPage As Integer
 
     Dim aryItem(40) As String
 
-    Dim lKan As Integer
-    Dim eumuiCol As genumCol
+    Dim lReportNo As Integer
+    Dim eCol As genumCol
     Dim lMitSub As Integer
 
     Dim sBefore As String
 
     Dim sNo As String
 
-    Dim strAryRenban() As String
-    Dim i21 As Integer
+    Dim asRenban() As String
+    Dim ii As Integer
 
     '進捗
     gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
@@ -623,25 +623,25 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
 
         lMitPage = 1
         lMitSub = 1
-        lXlsPage = 0
+        lRowExcel = 0
         sBefore = ""
 
         ' ReportNo carries on from the highest unit-price report already stored, so several
         ' unit-price sheets in one book are numbered one after another. The literal 7 in the query
         ' has to match genumReport.eDaika2, which the inserts below use. If only the format record
         ' from XlsToMdbInitType is present, the maximum is -1 and numbering starts at 1.
-        lKan = Convert.ToInt32(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 7))
-        If lKan = -1 Then
-            lKan = 0
+        lReportNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 7))
+        If lReportNo = -1 Then
+            lReportNo = 0
         End If
 
-        Do While lXlsPage < lRows
+        Do While lRowExcel < lRows
 
             ' Every 42-row page begins with a 7-row heading block. The report number is in row 0,
             ' column 3, the name and spec are in rows 1 and 2, and row 4 holds columns 19 and 18.
             ' After the heading, the same pass goes on to read the first detail pair.
-            If (lXlsPage + 1) Mod 42 = 1 Then
-                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
+            If (lRowExcel + 1) Mod 42 = 1 Then
+                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowExcel / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
 
                 '配列のクリア
                 Array.Clear(aryItem, 0, aryItem.Length)
@@ -660,58 +660,58 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
                 aryItem(33) = "0"
                 aryItem(34) = CType(7, String)
 
-                aryItem(24) = Trim(.Item(lXlsPage + 1, 1).Text & " " & .Item(lXlsPage + 2, 1).Text)
-                aryItem(25) = Trim(.Item(lXlsPage + 1, 3).Text & " " & .Item(lXlsPage + 2, 3).Text)
-                aryItem(26) = .Item(lXlsPage + 4, 19).Text
+                aryItem(24) = Trim(.Item(lRowExcel + 1, 1).Text & " " & .Item(lRowExcel + 2, 1).Text)
+                aryItem(25) = Trim(.Item(lRowExcel + 1, 3).Text & " " & .Item(lRowExcel + 2, 3).Text)
+                aryItem(26) = .Item(lRowExcel + 4, 19).Text
 
-                aryItem(27) = CType(ThatsNullNum(.Item(lXlsPage + 4, 18).Text), String)
+                aryItem(27) = CType(ThatsNullNum(.Item(lRowExcel + 4, 18).Text), String)
 
                 '033:見出し0101-0000
-                strAryRenban = Split(Trim(.Item(lXlsPage + 0, 3).Text), "-")
-                Dim o1 As Integer
-                o1 = 0
-                For i21 = UBound(strAryRenban) To 0 Step -1
-                    If IsNumeric(strAryRenban(i21)) Then
+                asRenban = Split(Trim(.Item(lRowExcel + 0, 3).Text), "-")
+                Dim lWork As Integer
+                lWork = 0
+                For ii = UBound(asRenban) To 0 Step -1
+                    If IsNumeric(asRenban(ii)) Then
                         ' The heading number is encoded the same way as the 号代価表 references, so
                         ' the encoded value can be compared across sheets. For example, "3-12"
                         ' gives 312.
-                        o1 = o1 + (CType(ThatsNullNum(strAryRenban(i21)), Double) * (100 ^ Math.Abs(i21 - UBound(strAryRenban))))
+                        lWork = lWork + (CType(ThatsNullNum(asRenban(ii)), Double) * (100 ^ Math.Abs(ii - UBound(asRenban))))
                     Else
-                        Select Case strAryRenban(i21)
+                        Select Case asRenban(ii)
                             Case "A"
-                                o1 = o1 + 10000
+                                lWork = lWork + 10000
                             Case "B"
-                                o1 = o1 + 20000
+                                lWork = lWork + 20000
                             Case "C"
-                                o1 = o1 + 30000
+                                lWork = lWork + 30000
                         End Select
                     End If
                 Next
-                aryItem(33) = CType(o1, String)
+                aryItem(33) = CType(lWork, String)
 
                 ' A new ReportNo and a heading record with LineNo 0 are written only when the
                 ' encoded number differs from the previous page. A continuation page of the same
-                ' report keeps lKan and lMitSub, so line numbers run on across pages.
+                ' report keeps lReportNo and lMitSub, so line numbers run on across pages.
                 If sBefore = aryItem(33) Then
                     lMitPage = lMitPage + 1
 
                 Else
                     lMitPage = lMitPage + 1
 
-                    lKan = lKan + 1
+                    lReportNo = lReportNo + 1
                     lMitSub = 1
 
                     gclsDbWork.AddNew("PdfStreamHead")
                     gclsDbWork.AddData("ReportId", genumReport.eDaika2)
-                    gclsDbWork.AddData("ReportNo", lKan)
+                    gclsDbWork.AddData("ReportNo", lReportNo)
                     gclsDbWork.AddData("LineNo", 0)
                     gclsDbWork.AddData("PageNo", lMitPage)
 
-                    For eumuiCol = genumCol.eMusi To genumCol.eUtiwakeKu3
-                        If eumuiCol = genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(eumuiCol), aryItem(eumuiCol))
+                    For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                        If eCol = genumCol.eUnit Then
+                            gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                         Else
-                            gclsDbWork.AddData(gsColName(eumuiCol), DeleteDoubleSpace(Trim(aryItem(eumuiCol))))
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(aryItem(eCol))))
                         End If
                     Next
 
@@ -720,7 +720,7 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
                     sBefore = aryItem(33)
                 End If
 
-                lXlsPage = lXlsPage + 7
+                lRowExcel = lRowExcel + 7
 
             End If
 
@@ -741,61 +741,61 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
             aryItem(33) = "0"
             aryItem(34) = "0"
 
-            aryItem(24) = Trim(.Item(lXlsPage, 3).Text & " " & .Item(lXlsPage + 1, 3).Text)
-            aryItem(25) = Trim(.Item(lXlsPage, 5).Text & " " & .Item(lXlsPage + 1, 5).Text)
+            aryItem(24) = Trim(.Item(lRowExcel, 3).Text & " " & .Item(lRowExcel + 1, 3).Text)
+            aryItem(25) = Trim(.Item(lRowExcel, 5).Text & " " & .Item(lRowExcel + 1, 5).Text)
 
-            aryItem(26) = Trim(.Item(lXlsPage + 1, 8).Text)
-            aryItem(27) = CType(ThatsNullNum(.Item(lXlsPage + 1, 10).Text), String)
+            aryItem(26) = Trim(.Item(lRowExcel + 1, 8).Text)
+            aryItem(27) = CType(ThatsNullNum(.Item(lRowExcel + 1, 10).Text), String)
 
             'issues:e2558 エクセルの空白が原因で対象行にコード付けがされていないので
             'すべての行に振られていないコードを消しておく。
-            Select Case Trim(.Item(lXlsPage + 1, 21).Text)
+            Select Case Trim(.Item(lRowExcel + 1, 21).Text)
                 Case "号内訳書"
-                    sNo = CType(GetNumInText(.Item(lXlsPage + 1, 19).Text), String)
+                    sNo = CType(GetNumInText(.Item(lRowExcel + 1, 19).Text), String)
 
                     aryItem(33) = sNo
                     aryItem(34) = CType(6, String)
                 Case "号代価表"
-                    strAryRenban = Split(Trim(.Item(lXlsPage + 1, 19).Text), "-")
+                    asRenban = Split(Trim(.Item(lRowExcel + 1, 19).Text), "-")
 
-                    Dim o1 As Integer
-                    o1 = 0
-                    For i21 = UBound(strAryRenban) To 0 Step -1
-                        If IsNumeric(strAryRenban(i21)) Then
-                            o1 = o1 + (CType(ThatsNullNum(strAryRenban(i21)), Double) * (100 ^ Math.Abs(i21 - UBound(strAryRenban))))
+                    Dim lWork As Integer
+                    lWork = 0
+                    For ii = UBound(asRenban) To 0 Step -1
+                        If IsNumeric(asRenban(ii)) Then
+                            lWork = lWork + (CType(ThatsNullNum(asRenban(ii)), Double) * (100 ^ Math.Abs(ii - UBound(asRenban))))
                         Else
-                            Select Case strAryRenban(i21)
+                            Select Case asRenban(ii)
                                 Case "A"
-                                    o1 = o1 + 10000
+                                    lWork = lWork + 10000
                                 Case "B"
-                                    o1 = o1 + 20000
+                                    lWork = lWork + 20000
                                 Case "C"
-                                    o1 = o1 + 30000
+                                    lWork = lWork + 30000
                             End Select
                         End If
                     Next
-                    aryItem(33) = CType(o1, String)
+                    aryItem(33) = CType(lWork, String)
                     aryItem(34) = CType(7, String)
 
                 Case Else
 
             End Select
 
-            aryItem(35) = .Item(lXlsPage, 21).Text
+            aryItem(35) = .Item(lRowExcel, 21).Text
 
             If aryItem(24) & aryItem(25) <> "" Then
 
                 gclsDbWork.AddNew("PdfStreamHead")
                 gclsDbWork.AddData("ReportId", genumReport.eDaika2)
-                gclsDbWork.AddData("ReportNo", lKan)
+                gclsDbWork.AddData("ReportNo", lReportNo)
                 gclsDbWork.AddData("LineNo", lMitSub)
                 gclsDbWork.AddData("PageNo", lMitPage)
 
-                For eumuiCol = genumCol.eMusi To genumCol.eUtiwakeKu3
-                    If eumuiCol = genumCol.eUnit Then
-                        gclsDbWork.AddData(gsColName(eumuiCol), aryItem(eumuiCol))
+                For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                    If eCol = genumCol.eUnit Then
+                        gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                     Else
-                        gclsDbWork.AddData(gsColName(eumuiCol), DeleteDoubleSpace(Trim(aryItem(eumuiCol))))
+                        gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(aryItem(eCol))))
                     End If
                 Next
 
@@ -803,16 +803,16 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
             End If
 
             lMitSub = lMitSub + 1
-            lXlsPage = lXlsPage + 2
+            lRowExcel = lRowExcel + 2
 
             'bug-fix:第99号代価表の最後に見出し行のみ印刷された行があってしまっていた
             ' The page number is raised at the next page's heading.
-            If (lXlsPage + 1) Mod 42 = 36 Then
-                lXlsPage = lXlsPage + 7
-                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
-            ElseIf (lXlsPage Mod 42 = 0) Then
-                lXlsPage = lXlsPage + 1
-                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lXlsPage / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
+            If (lRowExcel + 1) Mod 42 = 36 Then
+                lRowExcel = lRowExcel + 7
+                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowExcel / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
+            ElseIf (lRowExcel Mod 42 = 0) Then
+                lRowExcel = lRowExcel + 1
+                gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowExcel / lRows * (lMsgEnd - lMsgStart)) + lMsgStart)
             End If
 
 
