@@ -7,7 +7,7 @@ Public Class ExcelReportReader
     Private Enum genumCol
         eMusi = 18
         eUnit = 26
-        eUtiwakeKu3 = 39
+        eTemp3 = 39
     End Enum
 
 '****  エクセルファイル変換用クラス  ******************************************
@@ -300,10 +300,10 @@ Private Function XlsToMdbKeihi(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As St
                 gclsDbWork.AddData("LineNo", lMitSub)
                 gclsDbWork.AddData("PageNo", lMitPage)
 
-                ' aryItem is indexed by enum value from eMusi through eUtiwakeKu3, so those values
+                ' aryItem is indexed by enum value from eMusi through eTemp3, so those values
                 ' must stay within 0 to 40. Only eUnit is stored as read; every other column goes
                 ' through Trim and DeleteDoubleSpace.
-                For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                For eCol = genumCol.eMusi To genumCol.eTemp3
                     If eCol = genumCol.eUnit Then
                         gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                     Else
@@ -437,7 +437,7 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
                     gclsDbWork.AddData("LineNo", 0)
                     gclsDbWork.AddData("PageNo", lMitPage)
 
-                    For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                    For eCol = genumCol.eMusi To genumCol.eTemp3
                         If eCol = genumCol.eUnit Then
                             gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                         Else
@@ -531,7 +531,7 @@ Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, sMsg1 As 
                 gclsDbWork.AddData("LineNo", lMitSub)
                 gclsDbWork.AddData("PageNo", lMitPage)
 
-                For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                For eCol = genumCol.eMusi To genumCol.eTemp3
                     If eCol = genumCol.eUnit Then
                         gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                     Else
@@ -707,7 +707,7 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
                     gclsDbWork.AddData("LineNo", 0)
                     gclsDbWork.AddData("PageNo", lMitPage)
 
-                    For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                    For eCol = genumCol.eMusi To genumCol.eTemp3
                         If eCol = genumCol.eUnit Then
                             gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                         Else
@@ -791,7 +791,7 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
                 gclsDbWork.AddData("LineNo", lMitSub)
                 gclsDbWork.AddData("PageNo", lMitPage)
 
-                For eCol = genumCol.eMusi To genumCol.eUtiwakeKu3
+                For eCol = genumCol.eMusi To genumCol.eTemp3
                     If eCol = genumCol.eUnit Then
                         gclsDbWork.AddData(gsColName(eCol), aryItem(eCol))
                     Else

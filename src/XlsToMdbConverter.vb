@@ -1,16 +1,16 @@
 Public Class XlsToMdbConverter
 
-    ' Column positions of this layout's row array (the indent columns are eUnit-4 to eUnit).
+    ' Column positions of this layout's row array (the indent columns are eName-4 to eName).
     Private Enum genumCol
         eMusi = 18
-        eUnit = 24
-        eKoushu = 25
-        eCode = 26
-        eGentanka = 27
+        eName = 24
+        eStand = 25
+        eUnit = 26
+        eQuant1 = 27
         eNo = 33
-        eLevel = 34
+        eUserCodeType = 34
         eMisc = 35
-        eNullCol9 = 39
+        eTemp3 = 39
     End Enum
 
 #Region "モジュール作成情報"
@@ -100,27 +100,24 @@ Public Class XlsToMdbConverter
 
         On Error Resume Next
 
-        Dim lngRc As Integer
-        Dim lngRc1 As Integer
+        Dim lResult As Integer
 
         ' Any sheet name other than these two stores nothing and returns 0.
         If sSheetName = "内訳表" Then
             gclsXls.ProgressSub("内訳表を読込中...", "3/4", 10)
             ' The breakdown sheet reports progress from 10 to 50, and the statement sheet from 50
             ' to 90.
-            lngRc1 = XlsToMdbUtiwake(xlsBook, "内訳表を読込中...", "3/4", 10, 50)
+            lResult = XlsToMdbUtiwake(xlsBook, "内訳表を読込中...", "3/4", 10, 50)
         ElseIf sSheetName = "明細書" Then
             gclsXls.ProgressSub("明細書を読込中...", "3/4", 50)
-            lngRc1 = XlsToMdbMeisai(xlsBook, "明細書を読込中...", "3/4", 50, 90)
+            lResult = XlsToMdbMeisai(xlsBook, "明細書を読込中...", "3/4", 50, 90)
         End If
-
-        lngRc = lngRc1
 
         If Err.Number <> 0 Then Call ShowError()
         ' エラーオブジェクトのクリア
         If Err.Number <> 0 Then Err.Clear()
 
-        XlsToMdb = lngRc
+        XlsToMdb = lResult
 
     End Function
 
@@ -145,7 +142,7 @@ Public Class XlsToMdbConverter
         Dim i As Integer
         Dim lRow As Integer
         Dim lRowsCnt As Integer
-        Dim iCol As genumCol
+        Dim eCol As genumCol
         Dim lPage As Integer
         Dim lLine As Integer
         Dim sData() As String
@@ -180,14 +177,14 @@ Public Class XlsToMdbConverter
                 ReDim sData(40)
                 sData(18) = "0"
                 sData(19) = "0"
-                sData(genumCol.eGentanka) = "0"
+                sData(genumCol.eQuant1) = "0"
                 sData(28) = "0"
                 sData(29) = "0"
                 sData(30) = "0"
                 sData(31) = "0"
                 sData(32) = "0"
                 sData(genumCol.eNo) = "0"
-                sData(genumCol.eLevel) = "0"
+                sData(genumCol.eUserCodeType) = "0"
 
                 'ソースコード
                 sLeft = Split(.Item(lRow, 0).Text, vbLf)
@@ -200,33 +197,33 @@ Public Class XlsToMdbConverter
                 sLeft(2) = Trim$(sLeft(2))
 
                 ' The count of leading half-width spaces sets the indent column: 9 spaces go to
-                ' eUnit, 7 to eUnit-1, and so on down to 1 space for eUnit-4. The longest prefix
+                ' eName, 7 to eName-1, and so on down to 1 space for eName-4. The longest prefix
                 ' is tested first because a longer run also matches every shorter test. Text with
                 ' no leading space is placed in no column.
                 If Left(sLeft(0), 9) = Space(9) Then
-                    sData(genumCol.eUnit - 0) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 0) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 7) = Space(7) Then
-                    sData(genumCol.eUnit - 1) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 1) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 5) = Space(5) Then
-                    sData(genumCol.eUnit - 2) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 2) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 3) = Space(3) Then
-                    sData(genumCol.eUnit - 3) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 3) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 1) = Space(1) Then
-                    sData(genumCol.eUnit - 4) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 4) = Trim$(sLeft(0))
                 End If
 
                 '工事区分
                 'sDataに全角スペースがはいるので元に戻す。2005/04/05
                 If Len(sLeft(1)) + Len(sLeft(2)) > 0 Then
-                    sData(genumCol.eKoushu) = sLeft(1) & vbCrLf & sLeft(2)
+                    sData(genumCol.eStand) = sLeft(1) & vbCrLf & sLeft(2)
                 Else
-                    sData(genumCol.eKoushu) = ""
+                    sData(genumCol.eStand) = ""
                 End If
 
                 'コードNo.（一部欠落あり）
-                sData(genumCol.eCode) = .Item(lRow, 2).Text
+                sData(genumCol.eUnit) = .Item(lRow, 2).Text
                 '単価
-                sData(genumCol.eGentanka) = ThatsNullNum(.Item(lRow, 1).Text)
+                sData(genumCol.eQuant1) = ThatsNullNum(.Item(lRow, 1).Text)
 
                 'BookMark
                 sLeft = Split(.Item(lRow, 5).Text, vbLf)
@@ -238,30 +235,30 @@ Public Class XlsToMdbConverter
                 If sLeft(1) Like "明細　第*号表" Then
                     sTmp = GetNumInText(sLeft(1))
                     sData(genumCol.eNo) = sTmp
-                    sData(genumCol.eLevel) = 5
+                    sData(genumCol.eUserCodeType) = 5
                 ElseIf sLeft(1) Like "施工　第*号表" Then
                     ' Hyphens are removed before the number is extracted from the
                     ' construction-table reference.
                     sTmp = Replace(sLeft(1), "-", "")
                     sTmp = GetNumInText(sTmp)
                     sData(genumCol.eNo) = sTmp
-                    sData(genumCol.eLevel) = 6
+                    sData(genumCol.eUserCodeType) = 6
                 End If
 
                 '摘要
                 sData(genumCol.eMisc) = sLeft(2)
 
-                Select Case sData(genumCol.eLevel)
+                Select Case sData(genumCol.eUserCodeType)
 
                 Case 5, 6
 
                     ' A row that references a sub-table always prints at level 4. Its name is
-                    ' moved from the first filled indent column into eUnit.
-                    If Len(sData(genumCol.eUnit)) = 0 Then
+                    ' moved from the first filled indent column into eName.
+                    If Len(sData(genumCol.eName)) = 0 Then
                         For i = 0 To 3
-                            If Len(sData(genumCol.eUnit - 4 + i)) > 0 Then
-                                sData(genumCol.eUnit) = sData(genumCol.eUnit - 4 + i)
-                                sData(genumCol.eUnit - 4 + i) = ""
+                            If Len(sData(genumCol.eName - 4 + i)) > 0 Then
+                                sData(genumCol.eName) = sData(genumCol.eName - 4 + i)
+                                sData(genumCol.eName - 4 + i) = ""
                                 Exit For
                             End If
                         Next
@@ -271,16 +268,16 @@ Public Class XlsToMdbConverter
                     lLevel = 4
 
                 Case Else
-                    If Len(sData(genumCol.eCode)) > 0 Then
-                        If Len(sData(genumCol.eUnit)) > 0 Then
+                    If Len(sData(genumCol.eUnit)) > 0 Then
+                        If Len(sData(genumCol.eName)) > 0 Then
                             ' The name already sits at level 4, so the two work-class lines are
                             ' joined into one line.
-                            sData(genumCol.eKoushu) = Replace(sData(genumCol.eKoushu), vbCrLf, " ")
+                            sData(genumCol.eStand) = Replace(sData(genumCol.eStand), vbCrLf, " ")
                         Else
                             For i = 0 To 3
-                                If Len(sData(genumCol.eUnit - 4 + i)) > 0 Then
-                                    sData(genumCol.eUnit) = sData(genumCol.eUnit - 4 + i)
-                                    sData(genumCol.eUnit - 4 + i) = ""
+                                If Len(sData(genumCol.eName - 4 + i)) > 0 Then
+                                    sData(genumCol.eName) = sData(genumCol.eName - 4 + i)
+                                    sData(genumCol.eName - 4 + i) = ""
                                     Exit For
                                 End If
                             Next
@@ -289,11 +286,11 @@ Public Class XlsToMdbConverter
                     Else
                         ' A row without a code is a heading. Its work class is appended to the
                         ' name, and the level comes from the indent column.
-                        If Len(sData(genumCol.eKoushu)) > 0 Then
+                        If Len(sData(genumCol.eStand)) > 0 Then
                             For i = 0 To 3
-                                If Len(sData(genumCol.eUnit - 4 + i)) > 0 Then
-                                    sData(genumCol.eUnit - 4 + i) = sData(genumCol.eUnit - 4 + i) + " " + sData(genumCol.eKoushu)
-                                    sData(genumCol.eKoushu) = ""
+                                If Len(sData(genumCol.eName - 4 + i)) > 0 Then
+                                    sData(genumCol.eName - 4 + i) = sData(genumCol.eName - 4 + i) + " " + sData(genumCol.eStand)
+                                    sData(genumCol.eStand) = ""
                                     lLevel = i
                                     Exit For
                                 End If
@@ -313,13 +310,13 @@ Public Class XlsToMdbConverter
                     gclsDbWork.AddData("LineNo", lLine)
                     gclsDbWork.AddData("PageNo", lPage)
                     ' 各列のデータを編集
-                    For iCol = genumCol.eMusi To genumCol.eNullCol9
-                        ' The eUnit value is stored as built here, without the extra trim or
+                    For eCol = genumCol.eMusi To genumCol.eTemp3
+                        ' The eName value is stored as built here, without the extra trim or
                         ' double-space collapse applied to the other columns.
-                        If iCol <> genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(iCol), DeleteDoubleSpace(Trim$(sData(iCol))))
+                        If eCol <> genumCol.eName Then
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim$(sData(eCol))))
                         Else
-                            gclsDbWork.AddData(gsColName(iCol), sData(iCol))
+                            gclsDbWork.AddData(gsColName(eCol), sData(eCol))
                         End If
                     Next
                     gclsDbWork.AddUpdate()
@@ -378,7 +375,7 @@ Public Class XlsToMdbConverter
 
         Dim lRow As Integer
         Dim lRowsCnt As Integer
-        Dim iCol As genumCol
+        Dim eCol As genumCol
         Dim lPage As Integer
         Dim lLine As Integer
 
@@ -427,14 +424,14 @@ Public Class XlsToMdbConverter
                     ReDim sData(40)
                     sData(18) = "0"
                     sData(19) = "0"
-                    sData(genumCol.eGentanka) = "0"
+                    sData(genumCol.eQuant1) = "0"
                     sData(28) = "0"
                     sData(29) = "0"
                     sData(30) = "0"
                     sData(31) = "0"
                     sData(32) = "0"
                     sData(genumCol.eNo) = "0"
-                    sData(genumCol.eLevel) = 5
+                    sData(genumCol.eUserCodeType) = 5
 
                     '項目名
                     sLeft = Split(DeleteDoubleSpace(Trim$(.Item(lRow, 2).Text)), " ")
@@ -447,9 +444,9 @@ Public Class XlsToMdbConverter
                         sTmp = sTmp & " " & sLeft(i)
                     Next
                     ' This drops the leading space added by the join loop.
-                    sData(genumCol.eUnit) = Mid$(sTmp, 2)
-                    sData(genumCol.eCode) = Replace(sLeft(UBound(sLeft)), "当り", "")
-                    sData(genumCol.eGentanka) = ThatsNullNum(sLeft(UBound(sLeft) - 1))
+                    sData(genumCol.eName) = Mid$(sTmp, 2)
+                    sData(genumCol.eUnit) = Replace(sLeft(UBound(sLeft)), "当り", "")
+                    sData(genumCol.eQuant1) = ThatsNullNum(sLeft(UBound(sLeft) - 1))
 
                     'BookMark
                     sLeft = Split(Trim$(.Item(lRow, 0).Text), vbLf)
@@ -480,11 +477,11 @@ Public Class XlsToMdbConverter
                         gclsDbWork.AddData("LineNo", 0)
                         gclsDbWork.AddData("PageNo", lPage)
                         ' 各列のデータを編集
-                        For iCol = genumCol.eMusi To genumCol.eNullCol9
-                            If iCol <> genumCol.eUnit Then
-                                gclsDbWork.AddData(gsColName(iCol), DeleteDoubleSpace(Trim$(sData(iCol))))
+                        For eCol = genumCol.eMusi To genumCol.eTemp3
+                            If eCol <> genumCol.eName Then
+                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim$(sData(eCol))))
                             Else
-                                gclsDbWork.AddData(gsColName(iCol), sData(iCol))
+                                gclsDbWork.AddData(gsColName(eCol), sData(eCol))
                             End If
                         Next
                         gclsDbWork.AddUpdate()
@@ -500,14 +497,14 @@ Public Class XlsToMdbConverter
                 ReDim sData(40)
                 sData(18) = "0"
                 sData(19) = "0"
-                sData(genumCol.eGentanka) = "0"
+                sData(genumCol.eQuant1) = "0"
                 sData(28) = "0"
                 sData(29) = "0"
                 sData(30) = "0"
                 sData(31) = "0"
                 sData(32) = "0"
                 sData(genumCol.eNo) = "0"    ' これがないとエラー発生
-                sData(genumCol.eLevel) = "0"
+                sData(genumCol.eUserCodeType) = "0"
 
                 'ソースコード
                 sLeft = Split(.Item(lRow, 0).Text, vbLf)
@@ -519,30 +516,30 @@ Public Class XlsToMdbConverter
                 sLeft(2) = Trim$(sLeft(2))
 
                 If Left(sLeft(0), 9) = Space(9) Then
-                    sData(genumCol.eUnit - 0) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 0) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 7) = Space(7) Then
-                    sData(genumCol.eUnit - 1) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 1) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 5) = Space(5) Then
-                    sData(genumCol.eUnit - 2) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 2) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 3) = Space(3) Then
-                    sData(genumCol.eUnit - 3) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 3) = Trim$(sLeft(0))
                 ElseIf Left(sLeft(0), 1) = Space(1) Then
-                    sData(genumCol.eUnit - 4) = Trim$(sLeft(0))
+                    sData(genumCol.eName - 4) = Trim$(sLeft(0))
                 End If
 
                 '工事区分
                 'sDataに全角スペースがはいるので元に戻す。2005/04/05
                 If Len(sLeft(1)) + Len(sLeft(2)) > 0 Then
-                    sData(genumCol.eKoushu) = sLeft(1) & vbCrLf & sLeft(2)
+                    sData(genumCol.eStand) = sLeft(1) & vbCrLf & sLeft(2)
                 Else
-                    sData(genumCol.eKoushu) = ""
+                    sData(genumCol.eStand) = ""
                 End If
 
                 'コードNo.（一部欠落あり）
-                sData(genumCol.eCode) = .Item(lRow, 2).Text
+                sData(genumCol.eUnit) = .Item(lRow, 2).Text
 
                 '単価
-                sData(genumCol.eGentanka) = ThatsNullNum(.Item(lRow, 1).Text)
+                sData(genumCol.eQuant1) = ThatsNullNum(.Item(lRow, 1).Text)
 
                 'BookMark
                 sLeft = Split(.Item(lRow, 5).Text, vbLf)
@@ -551,26 +548,26 @@ Public Class XlsToMdbConverter
                 If sLeft(1) Like "明細　第*号表" Then
                     sTmp = GetNumInText(sLeft(1))
                     sData(genumCol.eNo) = sTmp
-                    sData(genumCol.eLevel) = 5
+                    sData(genumCol.eUserCodeType) = 5
                 ElseIf sLeft(1) Like "施工　第*号表" Then
                     sTmp = Replace(sLeft(1), "-", "")
                     sTmp = GetNumInText(sTmp)
                     sData(genumCol.eNo) = sTmp
-                    sData(genumCol.eLevel) = 6
+                    sData(genumCol.eUserCodeType) = 6
                 End If
 
                 '摘要
                 sData(genumCol.eMisc) = sLeft(2)
 
-                Select Case sData(genumCol.eLevel)
+                Select Case sData(genumCol.eUserCodeType)
 
                 Case 5, 6
 
-                    If Len(sData(genumCol.eUnit)) = 0 Then
+                    If Len(sData(genumCol.eName)) = 0 Then
                         For i = 0 To 3
-                            If Len(sData(genumCol.eUnit - 4 + i)) > 0 Then
-                                sData(genumCol.eUnit) = sData(genumCol.eUnit - 4 + i)
-                                sData(genumCol.eUnit - 4 + i) = ""
+                            If Len(sData(genumCol.eName - 4 + i)) > 0 Then
+                                sData(genumCol.eName) = sData(genumCol.eName - 4 + i)
+                                sData(genumCol.eName - 4 + i) = ""
                                 Exit For
                             End If
                         Next
@@ -579,25 +576,25 @@ Public Class XlsToMdbConverter
                     lLevel = 4
 
                 Case Else
-                    If Len(sData(genumCol.eCode)) > 0 Then
-                        If Len(sData(genumCol.eUnit)) > 0 Then
-                            sData(genumCol.eKoushu) = Replace(sData(genumCol.eKoushu), vbCrLf, " ")
+                    If Len(sData(genumCol.eUnit)) > 0 Then
+                        If Len(sData(genumCol.eName)) > 0 Then
+                            sData(genumCol.eStand) = Replace(sData(genumCol.eStand), vbCrLf, " ")
                         Else
                             For i = 0 To 3
-                                If Len(sData(genumCol.eUnit - 4 + i)) > 0 Then
-                                    sData(genumCol.eUnit) = sData(genumCol.eUnit - 4 + i)
-                                    sData(genumCol.eUnit - 4 + i) = ""
+                                If Len(sData(genumCol.eName - 4 + i)) > 0 Then
+                                    sData(genumCol.eName) = sData(genumCol.eName - 4 + i)
+                                    sData(genumCol.eName - 4 + i) = ""
                                     Exit For
                                 End If
                             Next
                         End If
                         lLevel = 4
                     Else
-                        If Len(sData(genumCol.eKoushu)) > 0 Then
+                        If Len(sData(genumCol.eStand)) > 0 Then
                             For i = 0 To 3
-                                If Len(sData(genumCol.eUnit - 4 + i)) > 0 Then
-                                    sData(genumCol.eUnit - 4 + i) = sData(genumCol.eUnit - 4 + i) + " " + sData(genumCol.eKoushu)
-                                    sData(genumCol.eKoushu) = ""
+                                If Len(sData(genumCol.eName - 4 + i)) > 0 Then
+                                    sData(genumCol.eName - 4 + i) = sData(genumCol.eName - 4 + i) + " " + sData(genumCol.eStand)
+                                    sData(genumCol.eStand) = ""
                                     lLevel = i
                                     Exit For
                                 End If
@@ -616,11 +613,11 @@ Public Class XlsToMdbConverter
                     gclsDbWork.AddData("PageNo", lPage)
 
                     ' 各列のデータを編集
-                    For iCol = genumCol.eMusi To genumCol.eNullCol9
-                        If iCol <> genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(iCol), DeleteDoubleSpace(Trim$(sData(iCol))))
+                    For eCol = genumCol.eMusi To genumCol.eTemp3
+                        If eCol <> genumCol.eName Then
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim$(sData(eCol))))
                         Else
-                            gclsDbWork.AddData(gsColName(iCol), sData(iCol))
+                            gclsDbWork.AddData(gsColName(eCol), sData(eCol))
                         End If
                     Next
 
