@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports VB = Microsoft.VisualBasic
 
 ''' <summary>
 ''' Imports the priced-out design sheet: breakdown lines and unit-price analysis tables with
@@ -83,13 +82,12 @@ Public Class EstimateSheetImporter
         Dim xlsSheet As C1.C1Excel.XLSheet
         Dim lRow As Integer
         Dim lLastRow As Integer
-        Dim sKouji As String
-        Const lntMaxCol As Short = 40
-        Dim sField(lntMaxCol) As String
+        Const nMaxCol As Short = 40
+        Dim sField(nMaxCol) As String
         Dim j As Integer
 
-        Dim lMsgPos As Integer
-        Dim lProgPos As Integer
+        Dim lLineNo As Integer
+        Dim lPageNo As Integer
 
         'XlsSheet1シート読込
         gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
@@ -97,17 +95,16 @@ Public Class EstimateSheetImporter
 
         With xlsSheet
             lLastRow = .Rows.Count
-            lProgPos = 1
-            lMsgPos = 1
+            lPageNo = 1
+            lLineNo = 1
             lRow = 0
-            sKouji = ""
 
             Dim laststr As String
 
-            Dim daika_miko As Boolean
+            Dim bUtiwakeEnd As Boolean
             ' Starts at 1 so detail lines before any level-4 row keep their own quantity.
-            Dim iBunshi As Decimal = 1
-            daika_miko = False
+            Dim dBunshi As Decimal = 1
+            bUtiwakeEnd = False
 
             'Deta Read & Write
             For lRow = 0 To lLastRow Step 43
@@ -136,7 +133,7 @@ Public Class EstimateSheetImporter
                         If laststr = "＊直接工事費＊" Or laststr = "＊直接委託費＊" Then
                             ' The direct cost row closes the breakdown, so no later page is read
                             ' for it.
-                            daika_miko = True
+                            bUtiwakeEnd = True
                             Exit For
                         ElseIf IsNumeric(laststr) Then
                             '明細行かチェック
@@ -159,17 +156,17 @@ Public Class EstimateSheetImporter
                                     sField(26) = "式"
                                     sField(27) = 1
 
-                                    Dim iBunbo As Decimal
+                                    Dim dBunbo As Decimal
 
                                     ' A level-4 row sets a multiplier: its quantity divided by the
                                     ' bracketed number in column 56. For example, 10 with "(4)"
                                     ' gives 2.5. A bracket of 0 or 1, or none, leaves the quantity
                                     ' itself as the multiplier.
-                                    iBunshi = ThatsNullNum(Trim(.Item(j + 3, 22).Text))
-                                    iBunbo = ThatsNullNum(Replace(Replace(Trim(.Item(j + 2, 56).Text), "(", ""), ")", ""))
+                                    dBunshi = ThatsNullNum(Trim(.Item(j + 3, 22).Text))
+                                    dBunbo = ThatsNullNum(Replace(Replace(Trim(.Item(j + 2, 56).Text), "(", ""), ")", ""))
 
-                                    If iBunbo <> 0 And iBunbo <> 1 Then
-                                        iBunshi = iBunshi / iBunbo
+                                    If dBunbo <> 0 And dBunbo <> 1 Then
+                                        dBunshi = dBunshi / dBunbo
                                     End If
 
                                 Case 6
@@ -181,10 +178,10 @@ Public Class EstimateSheetImporter
                                     ' Detail lines are scaled by the last multiplier and rounded
                                     ' to 4 places, so 3 under 2.5 gives 7.5. The multiplier holds
                                     ' until the next level-4 row, also across pages.
-                                    If iBunshi = 1 Then
+                                    If dBunshi = 1 Then
                                         sField(27) = dwSuuryou
                                     Else
-                                        sField(27) = Round(dwSuuryou * iBunshi, 4)
+                                        sField(27) = Round(dwSuuryou * dBunshi, 4)
                                     End If
                                     laststr = .Item(j + 3, 51).Text
                                     '遡って内容チェック
@@ -221,20 +218,20 @@ Public Class EstimateSheetImporter
                             ' Only rows that got a unit are stored. Levels 0 and 5, and detail
                             ' lines with a blank unit, are dropped but still use up a line number.
                             If Len(sField(26)) > 0 Then
-                                SaveDBLineData(genumReport.eUtiwake, 0, lMsgPos, lProgPos, sField)
+                                SaveDBLineData(genumReport.eUtiwake, 0, lLineNo, lPageNo, sField)
                             End If
                         End If
-                        lMsgPos = lMsgPos + 1
+                        lLineNo = lLineNo + 1
                     Next
 
 
                 End If
-                If daika_miko = True Then
+                If bUtiwakeEnd = True Then
                     '何度も出てこないようにする
                     Exit For
                 End If
 
-                lProgPos = lProgPos + 1
+                lPageNo = lPageNo + 1
 
                 ' Scales the page start into the message range: row 430 of 1000 over 0 to 100
                 ' shows 43.
@@ -244,7 +241,6 @@ Public Class EstimateSheetImporter
         'Resource release
         xlsSheet = Nothing
 
-        XLSheet1ExitSub:
         ' On Error Resume Next skips failing cells. This returns the last error skipped, or 0 only
         ' if none occurred.
         XlsToMdbUtiwake = Err.Number
@@ -260,15 +256,14 @@ Public Class EstimateSheetImporter
         Dim xlsSheet As C1.C1Excel.XLSheet
         Dim lRow As Integer
         Dim lLastRow As Integer
-        Const lntMaxCol As Short = 40
-        Dim sField(lntMaxCol) As String
+        Const nMaxCol As Short = 40
+        Dim sField(nMaxCol) As String
         Dim j As Integer
 
-        Dim lMsgPos As Integer
-        Dim dwUtiwakeNo As Integer
+        Dim lLineNo As Integer
+        Dim lReportNo As Integer
         Dim sDBDaika_hItemNo_old As String
-        Dim Flg_Daika_ItemTop As Boolean
-        Dim iGendaika As Integer
+        Dim lPageNo As Integer
         'XlsSheet1シート読込
         gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
         xlsSheet = xlsBook.Sheets(sSheetName)
@@ -276,22 +271,19 @@ Public Class EstimateSheetImporter
         With xlsSheet
             lLastRow = .Rows.Count
             ' Counted up on every table page, so the first page is saved with 2.
-            iGendaika = 1
-            lMsgPos = 1
+            lPageNo = 1
+            lLineNo = 1
             lRow = 0
             sDBDaika_hItemNo_old = ""
             '代価表No取得
-            dwUtiwakeNo = gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & CStr(genumReport.eDaika1))
+            lReportNo = gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & CStr(genumReport.eDaika1))
             ' -1 means only the type header exists, so the first table gets number 1.
-            If dwUtiwakeNo = -1 Then dwUtiwakeNo = 0
-
-            Flg_Daika_ItemTop = False
+            If lReportNo = -1 Then lReportNo = 0
 
             Dim laststr As String
             Dim ary() As String
             Dim idx As Integer
             Dim j2 As Integer
-            Flg_Daika_ItemTop = True
             'Deta Read & Write
             For lRow = 0 To lLastRow Step 43
                 '明細行を読み込む
@@ -313,30 +305,30 @@ Public Class EstimateSheetImporter
                     '数量チェック
                     Dim dwSuuryou_tan As Decimal
                     Dim dwSuuryou_Gokei As Decimal
-                    Dim dwTan_txt As String
-                    Dim dwGokei_txt As String
+                    Dim sTanTxt As String
+                    Dim sGokeiTxt As String
                     dwSuuryou_tan = 0
                     dwSuuryou_Gokei = 0
-                    dwTan_txt = ""
-                    dwGokei_txt = ""
+                    sTanTxt = ""
+                    sGokeiTxt = ""
                     ' Looks for the total and per-unit rows; the per-unit row ends the search.
                     For j = lRow + 6 To lRow + 39 Step 3
                         If .Item(j + 1, 1).Text = "＊＊＊合計＊＊＊" Then
                             dwSuuryou_Gokei = ThatsNullNum(.Item(j + 1, 19).Text)
-                            dwGokei_txt = .Item(j + 1, 25).Text
+                            sGokeiTxt = .Item(j + 1, 25).Text
                         ElseIf .Item(j + 1, 1).Text = "＊＊単位当り＊＊" Then
                             dwSuuryou_tan = ThatsNullNum(.Item(j + 1, 19).Text)
-                            dwTan_txt = .Item(j + 1, 25).Text
+                            sTanTxt = .Item(j + 1, 25).Text
                             Exit For
                         End If
                     Next
                     ' A nonzero total wins over the per-unit quantity. With neither, the table
                     ' counts as 1 式.
                     If dwSuuryou_Gokei <> 0 Then
-                        sField(26) = dwGokei_txt
+                        sField(26) = sGokeiTxt
                         sField(27) = dwSuuryou_Gokei
                     ElseIf dwSuuryou_tan <> 0 Then
-                        sField(26) = dwTan_txt
+                        sField(26) = sTanTxt
                         sField(27) = dwSuuryou_tan
                     Else
                         sField(26) = "式"
@@ -359,12 +351,12 @@ Public Class EstimateSheetImporter
                     ' A table continued on the next page repeats its number. It gets no new header
                     ' or report number, and its line numbers go on from the previous page.
                     If sDBDaika_hItemNo_old = sField(33) Then
-                        iGendaika = iGendaika + 1
+                        lPageNo = lPageNo + 1
                     Else
-                        iGendaika = iGendaika + 1
-                        dwUtiwakeNo = dwUtiwakeNo + 1
-                        lMsgPos = 1
-                        SaveDBLineData(genumReport.eDaika1, dwUtiwakeNo, 0, iGendaika, sField)
+                        lPageNo = lPageNo + 1
+                        lReportNo = lReportNo + 1
+                        lLineNo = 1
+                        SaveDBLineData(genumReport.eDaika1, lReportNo, 0, lPageNo, sField)
                         sDBDaika_hItemNo_old = sField(33)
                     End If
                     For j = lRow + 6 To lRow + 39 Step 3
@@ -412,9 +404,9 @@ Public Class EstimateSheetImporter
                         sField(35) = .Item(j + 2, 44).Text
                         ' Rows without a name are not stored, but still use up a line number.
                         If sField(24) <> "" Then
-                            SaveDBLineData(genumReport.eDaika1, dwUtiwakeNo, lMsgPos, iGendaika, sField)
+                            SaveDBLineData(genumReport.eDaika1, lReportNo, lLineNo, lPageNo, sField)
                         End If
-                        lMsgPos = lMsgPos + 1
+                        lLineNo = lLineNo + 1
                     Next
                 End If
                 gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lLastRow * (lMsgEnd - lMsgStart)) + lMsgStart)
@@ -423,7 +415,6 @@ Public Class EstimateSheetImporter
         'Resource release
         xlsSheet = Nothing
 
-        XLSheet3ExitSub:
         XlsToMdbDaika = Err.Number
         If Err.Number <> 0 Then
             Call ShowError()

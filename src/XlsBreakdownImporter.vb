@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports C1.C1Excel
-Imports VB = Microsoft.VisualBasic
 
 ''' <summary>
 ''' Reads the quantity summary from the "工事数量総括表" sheet of an opened C1XLBook and stores its level 1
@@ -70,7 +69,7 @@ Public Class XlsBreakdownImporter
         Dim xlsSheet As XLSheet
         Dim eColno As genumCol
         Dim iLvlMax As Integer
-        Dim eColstart As Integer
+        Dim lLastLevel As Integer
 
         Call gclsXls.ProgressSub(sMsg1, sMsg2, lMsgStart)
 
@@ -105,8 +104,8 @@ Public Class XlsBreakdownImporter
             Dim i As Integer
             Dim lPage As Integer
             Dim lLineNo As Integer
-            '改ページがあった場合
-            Dim bMomain As Boolean
+            '≪本工事費≫の次の行から読込を再開する場合
+            Dim bResumeData As Boolean
             'データ行の場合
             Dim bData As Boolean
             '本文の先頭行の場合
@@ -117,7 +116,7 @@ Public Class XlsBreakdownImporter
             lRow = 3 'データ行の初期行位置
             bData = True    '(データ行のデフォルトTrue)
             bFirstLine = True
-            Dim iRow As Integer = 1 '相対
+            Dim lRelativeNo As Integer = 1 '相対
             Do While lRow < lRowMax
                 ' After the " 直接工事費計" row, no rows are stored until a "≪本工事費≫" row. That row
                 ' itself is skipped, and storing resumes on the next row.
@@ -125,7 +124,7 @@ Public Class XlsBreakdownImporter
                     bData = False    'データ行のデフォルトFalse
                 Else
                     If InStr(ThatsNull(.Item(lRow, 0).Value), "≪本工事費≫") > 0 Then
-                        bMomain = True   '改ページがあった場合
+                        bResumeData = True
                         bData = False    'データ行のデフォルトFalse
                     End If
                 End If
@@ -181,9 +180,9 @@ Public Class XlsBreakdownImporter
                                 sColData(25) = ""
                             End If
 
-                            sColData(33) = iRow
+                            sColData(33) = lRelativeNo
                             sColData(34) = 6
-                            iRow = iRow + 1
+                            lRelativeNo = lRelativeNo + 1
                     End Select
 
                     '３列目
@@ -195,7 +194,7 @@ Public Class XlsBreakdownImporter
                     'データ表示
                     If 1 <= lIntLevel AndAlso lIntLevel <= 4 Then
                         ' Remembers the level of the last item row for the page-break step below.
-                        eColstart = lIntLevel
+                        lLastLevel = lIntLevel
                         ' The row is stored only if one of indexes 20 to 24 holds a name. i
                         ' reaches 5 when all are empty.
                         For i = 0 To 4
@@ -237,14 +236,14 @@ Public Class XlsBreakdownImporter
                     lRow = lRow + 3
                     ' When the last item was level 4, the relative number skips one value at each
                     ' page break.
-                    If eColstart = 4 Then
-                        iRow = iRow + 1
+                    If lLastLevel = 4 Then
+                        lRelativeNo = lRelativeNo + 1
                     End If
                     Call gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRow / lRowMax * (lMsgEnd - lMsgStart)) + lMsgStart)
                 End If
-                If bMomain Then
+                If bResumeData Then
                     bData = True
-                    bMomain = False
+                    bResumeData = False
                 End If
             Loop
 

@@ -99,7 +99,7 @@ Public Class XlsReportImporter
     Function XlsToMdb(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String) As Integer
         On Error Resume Next
         Dim lSheet As Integer
-        Dim i As Integer
+        Dim lResult As Integer
 
         If sSheetName.Length = 0 Then
             XlsToMdb = 0
@@ -122,22 +122,22 @@ Public Class XlsReportImporter
         gclsXls.ProgressSub(lSheet.ToString + "シート目を読込中...", "", 10 + Int(lSheet / (xlsBook.Sheets.Count - 1) * 80))
 
         If sSheetName.IndexOf("本工事費内訳書") > -1 Then
-            i = XlsToMdbUtiwake(xlsBook, sSheetName, lSheet)
+            lResult = XlsToMdbUtiwake(xlsBook, sSheetName, lSheet)
         ElseIf sSheetName.IndexOf("Ａ代価") > -1 Then
-            i = XlsToMdbMeisai(xlsBook, sSheetName, lSheet)
+            lResult = XlsToMdbMeisai(xlsBook, sSheetName, lSheet)
         ElseIf sSheetName.IndexOf("Ｂ代価") > -1 Then
-            i = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika1)
+            lResult = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika1)
         ElseIf sSheetName.IndexOf("Ｃ代価") > -1 Then
-            i = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika2)
+            lResult = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika2)
         ElseIf sSheetName.IndexOf("特殊単価表") > -1 Then
-            i = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika3)
+            lResult = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika3)
         ElseIf sSheetName.IndexOf("施工単価表") > -1 Then
             ' A construction unit-price sheet whose name has neither marker is not read, so the
             ' function returns 0.
             If sSheetName.IndexOf("Sxxx") > -1 Then
-                i = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika4)
+                lResult = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika4)
             ElseIf sSheetName.IndexOf("Jxxx") > -1 Then
-                i = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika5)
+                lResult = XlsToMdbDaika(xlsBook, sSheetName, lSheet, genumReport.eDaika5)
             End If
         End If
         ' These run for every report type after each sheet, whichever sheet was read.
@@ -148,7 +148,7 @@ Public Class XlsReportImporter
         SetMdbStreamHeadUpperStand(genumReport.eDaika4)
         SetMdbStreamHeadUpperStand(genumReport.eDaika5)
 
-        XlsToMdb = i
+        XlsToMdb = lResult
         ' Under Resume Next a failing statement is skipped and the import continues. The number
         ' returned is the last error raised, or 0 when none was.
         If Err.Number <> 0 Then
@@ -161,7 +161,7 @@ Public Class XlsReportImporter
     Private Function XlsToMdbUtiwake(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal lSheetNumber As Integer) As Integer
         On Error Resume Next
         Dim XlsSheet As C1.C1Excel.XLSheet
-        Dim lRow As Integer, lRows As Integer, i As Integer, j As Integer, sText As String, lWork As Integer
+        Dim lRow As Integer, lRows As Integer, i As Integer, sText As String, lWork As Integer
         Dim ColX(40) As String, bSetFirst As Boolean
         Dim lReportNo As Integer, lLineNo As Integer, lPageNo As Integer
 
@@ -484,7 +484,7 @@ Public Class XlsReportImporter
     Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sSheetName As String, ByVal lSheetNumber As Integer, ByVal eReport As genumReport) As Integer
         On Error Resume Next
         Dim XlsSheet As C1.C1Excel.XLSheet
-        Dim lRow As Integer, lRows As Integer, eCol As genumCol, i As Integer, sText As String
+        Dim lRow As Integer, lRows As Integer, eCol As genumCol, sText As String
         Dim ColX(40) As String
         Dim lReportNo As Integer, lLineNo As Integer, lPageNo As Integer
         Dim sTanka As String
@@ -664,9 +664,9 @@ Public Class XlsReportImporter
         v = Split(s, "-")
         ' Makes sure v(1) exists even when the text has no "-". In that case v(1) is Nothing.
         ReDim Preserve v(1)
-        Dim sVal1 As Integer, sVal2 As Integer
-        sVal1 = CInt(GetNumInText(v(0)))
-        sVal2 = CInt(GetNumInText(v(1)))
-        GetValNumber = (sVal1 * 1000 + sVal2).ToString
+        Dim lVal1 As Integer, lVal2 As Integer
+        lVal1 = CInt(GetNumInText(v(0)))
+        lVal2 = CInt(GetNumInText(v(1)))
+        GetValNumber = (lVal1 * 1000 + lVal2).ToString
     End Function
 End Class
