@@ -1,7 +1,4 @@
 Imports C1.C1Excel
-Imports C1.Win.C1FlexGrid
-Imports Microsoft.VisualBasic
-Imports System.Math
 
 ''' <summary>
 ''' Imports the "内訳書" sheet. A row's level comes from the full-width indentation and circled markers
@@ -75,9 +72,9 @@ Public Class BreakdownSheetImporter
             Dim lLineNo As Integer
             Dim lRow As Integer
             Dim lLevel As Integer
-            Dim lMusi As Integer
-            Dim sMusi As String
-            Dim bNote2 As Boolean
+            Dim lDetailNo As Integer
+            Dim sItem As String
+            Dim bHeadTop As Boolean
 
             lRowMax = .Rows.Count
 
@@ -103,17 +100,17 @@ Public Class BreakdownSheetImporter
                 sData(31) = "0" : sData(32) = "0" : sData(33) = "0" : sData(34) = "0"
 
                 '項目建 '設計書マスタに対応するためのチェック
-                sMusi = Replace(Replace(ThatsNull(.Item(lRowCur, 1).Text), vbLf, ""), vbCr, "")
+                sItem = Replace(Replace(ThatsNull(.Item(lRowCur, 1).Text), vbLf, ""), vbCr, "")
                 ' From an indirect-cost row, the import jumps to the next row whose column 1
                 ' starts with "【". That row begins a new page and flags the next written record.
                 ' If no such row exists, lRow ends past lRowMax - 1 and the import stops.
                 If InStr(.Item(lRowCur, 1).Text, "・・・間接工事費") > 0 Then
                     For lRow = lRowCur + 1 To lRowMax - 1
-                        sMusi = ThatsNull(.Item(lRow, 1).Text)
+                        sItem = ThatsNull(.Item(lRow, 1).Text)
                         '1がいつなくなるか未確認   ###2010.09.05###
-                        If sMusi.Length > 0 AndAlso sMusi.Substring(0, 1) = "【" Then
+                        If sItem.Length > 0 AndAlso sItem.Substring(0, 1) = "【" Then
                             lPageNo = lPageNo + 1
-                            bNote2 = True
+                            bHeadTop = True
                             lRowCur = lRow
                             Exit For
                         End If
@@ -125,24 +122,24 @@ Public Class BreakdownSheetImporter
                 ' Level prefixes: eight full-width spaces give 4, six plus ③ give 3, five plus ②
                 ' give 2, four plus ① give 1, and "・・・・直接" gives 0. Anything else, including the
                 ' "【" row, is skipped.
-                If Left(sMusi, Len("　　　　　　　　")) = "　　　　　　　　" Then
-                    sData(24) = Trim(sMusi)
+                If Left(sItem, Len("　　　　　　　　")) = "　　　　　　　　" Then
+                    sData(24) = Trim(sItem)
                     lLevel = 4
                 Else
-                    If Left(sMusi, Len("　　　　　　③")) = "　　　　　　③" Then
-                        sData(23) = Trim(sMusi)
+                    If Left(sItem, Len("　　　　　　③")) = "　　　　　　③" Then
+                        sData(23) = Trim(sItem)
                         lLevel = 3
                     Else
-                        If Left(sMusi, Len("　　　　　②")) = "　　　　　②" Then
-                            sData(22) = Trim(sMusi)
+                        If Left(sItem, Len("　　　　　②")) = "　　　　　②" Then
+                            sData(22) = Trim(sItem)
                             lLevel = 2
                         Else
-                            If Left(sMusi, Len("　　　　①")) = "　　　　①" Then
-                                sData(21) = Trim(sMusi)
+                            If Left(sItem, Len("　　　　①")) = "　　　　①" Then
+                                sData(21) = Trim(sItem)
                                 lLevel = 1
                             Else
-                                If Left(sMusi, Len("・・・・直接")) = "・・・・直接" Then
-                                    sData(20) = Trim(sMusi)
+                                If Left(sItem, Len("・・・・直接")) = "・・・・直接" Then
+                                    sData(20) = Trim(sItem)
                                     lLevel = 0
                                 Else
                                     lLevel = -1
@@ -163,8 +160,8 @@ Public Class BreakdownSheetImporter
                         sData(27) = ThatsNullNum(.Item(lRowCur, 3).Text)
                         ' Detail rows are numbered 1, 2, 3 and so on in field 33. Headings do not
                         ' advance the count.
-                        lMusi = lMusi + 1
-                        sData(33) = lMusi
+                        lDetailNo = lDetailNo + 1
+                        sData(33) = lDetailNo
                         sData(34) = 6  '予p191/14   明細金抜き設計書 項目行    ###2012.03.13### 
                     Else
                         '単位
@@ -175,8 +172,8 @@ Public Class BreakdownSheetImporter
 
                     If lLevel >= 0 And lLevel <= 4 Then
                         'DB書込み
-                        If bNote2 Then sData(19) = "1"
-                        bNote2 = False
+                        If bHeadTop Then sData(19) = "1"
+                        bHeadTop = False
 
                         gclsDbWork.AddNew("PdfStreamHead")
                         gclsDbWork.AddData("ReportId", genumReport.eUtiwake)

@@ -65,7 +65,6 @@ Public Class Class1010013Csv
         ' Holds one output record. Indexes 18 to 35 are filled below and the rest stay empty.
         Dim sColData(40) As String
 
-        Dim lRowTemp As Integer
         Dim lRowCnt As Integer
         Dim lIntLevel As Integer
 
@@ -94,7 +93,6 @@ Public Class Class1010013Csv
             ' 内訳のレベル３が"空白"のレコードがあるので削除できない
             oReader.TrimWhiteSpace = False
 
-            lRowTemp = 1
             lRowCnt = 1
 
             ' No row counts as an item until the heading row below has been seen.

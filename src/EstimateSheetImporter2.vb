@@ -76,9 +76,9 @@ Public Class EstimateSheetImporter2
             Dim lRow As Integer
             Dim lCol As Integer
             Dim lLevel As Integer
-            Dim lMusi As Integer
+            Dim lDetailNo As Integer
             Dim sWork1 As String
-            Dim sKisyaku As String
+            Dim sKikaku As String
             Dim sName As String
             Dim lNum As Integer
 
@@ -149,7 +149,7 @@ Public Class EstimateSheetImporter2
                 '本文B 例 00_x000D オフィスチェア（固定脚４本脚）_x000D_天然木_x000D_背郡付き
                 sName = ThatsNull(.Item(lRowCur, 6).Text)
                 sWork1 = ""
-                sKisyaku = ""
+                sKikaku = ""
                 '### 2015.01.19 エクセルファイルに直接つながっているxlr.xlmは、内部にCrLfが含まれているため、除去必要
                 If sName.Length > 0 Then
                     lLevel = 4
@@ -160,14 +160,14 @@ Public Class EstimateSheetImporter2
                     ' with an empty spec.
                     If lNum > 0 Then
                         sWork1 = sName.Substring(0, lNum)
-                        sKisyaku = sName.Substring(lNum + 1, sName.Length - (lNum + 1))
-                        sKisyaku = Replace(sKisyaku, vbLf, " ")
+                        sKikaku = sName.Substring(lNum + 1, sName.Length - (lNum + 1))
+                        sKikaku = Replace(sKikaku, vbLf, " ")
                     Else
                         sWork1 = sName
-                        sKisyaku = ""
+                        sKikaku = ""
                     End If
                     sData(24) = sWork1          '名称
-                    sData(25) = sKisyaku        '規格
+                    sData(25) = sKikaku        '規格
                 End If
 
                 'レベルの小さいレコードは規格の後につくBreak
@@ -204,8 +204,8 @@ Public Class EstimateSheetImporter2
 
                     ' Detail rows are numbered 1, 2, 3 and so on in field 33. Heading rows do not
                     ' advance the count.
-                    lMusi = lMusi + 1
-                    sData(33) = lMusi
+                    lDetailNo = lDetailNo + 1
+                    sData(33) = lDetailNo
                     sData(34) = 6  '予p191/14   明細金抜き設計書 項目行    ###2012.03.13### 
                 End If
 

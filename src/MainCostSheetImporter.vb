@@ -58,11 +58,10 @@ Public Class MainCostSheetImporter
             Dim lPageNo As Integer
             Dim lLineNo As Integer
             Dim lLevel As Integer
-            Dim sMusi As String
+            Dim sItem As String
             Dim bFirst As Boolean
-            Dim bNoUse As Boolean
+            Dim bUse As Boolean
             Dim bReuse As Boolean
-            Dim lFirstLine As Integer
             Dim lIndex As Integer
 
             lRowMax = .Rows.Count
@@ -73,17 +72,16 @@ Public Class MainCostSheetImporter
             ' row.
             lRowCur = 2
             bFirst = True
-            bNoUse = True
-            lFirstLine = 1
+            bUse = True
 
             Do While lRowCur < lRowMax
                 '検索を開始する値を限定する
                 If InStr(ThatsNull(.Item(lRowCur, 2).Value), "直接工事費計") > 0 Then
                     ' From the first row containing "直接工事費計", that row and every later one are not
                     ' written.
-                    bNoUse = False
+                    bUse = False
                 End If
-                If bNoUse = True Then
+                If bUse = True Then
                     '行設定の初期化
                     Array.Clear(sData, 0, sData.Length)
                     sData(18) = "0" : sData(19) = "0"
@@ -91,30 +89,30 @@ Public Class MainCostSheetImporter
                     sData(31) = "0" : sData(32) = "0" : sData(33) = "0" : sData(34) = "0"
 
                     lLevel = -1
-                    sMusi = ThatsNull(.Item(lRowCur, 2).Value)
+                    sItem = ThatsNull(.Item(lRowCur, 2).Value)
                     '項目
-                    If sMusi.StartsWith("        ") Then
+                    If sItem.StartsWith("        ") Then
                         lLevel = 4  '"名称なので４つインデント"
-                    ElseIf sMusi.StartsWith("      ") Then
+                    ElseIf sItem.StartsWith("      ") Then
                         lLevel = 3  '"種別なので３つインデント"
-                    ElseIf sMusi.StartsWith("    ") Then
+                    ElseIf sItem.StartsWith("    ") Then
                         lLevel = 2  '"工種なので２つインデント"
-                    ElseIf sMusi.StartsWith("  ") Then
+                    ElseIf sItem.StartsWith("  ") Then
                         lLevel = 1  '"工事なので１つインデント"
                     Else
                         lLevel = 0  '"費目"
                     End If
                     Select Case lLevel
                         Case 0
-                            sData(20) = Trim(sMusi)
+                            sData(20) = Trim(sItem)
                         Case 1
-                            sData(21) = Trim(sMusi)
+                            sData(21) = Trim(sItem)
                         Case 2
-                            sData(22) = Trim(sMusi)
+                            sData(22) = Trim(sItem)
                         Case 3
-                            sData(23) = Trim(sMusi)
+                            sData(23) = Trim(sItem)
                         Case 4
-                            sData(24) = Trim(sMusi)
+                            sData(24) = Trim(sItem)
                         Case Else
                             sData(24) = ""
                     End Select
@@ -175,7 +173,7 @@ Public Class MainCostSheetImporter
                     gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowCur / lRowMax * (lMsgEnd - lMsgStart)) + lMsgStart)
                 End If
                 If bReuse Then
-                    bNoUse = True
+                    bUse = True
                     bReuse = False
                 End If
             Loop

@@ -90,7 +90,7 @@ Public Class XlsImporter
         Dim xlsSheet As XLSheet
         Dim lRow As Integer
         Dim lRows As Integer
-        Dim lCol As genumCol
+        Dim eCol As genumCol
         Dim sSheetData(40) As String
         Dim sCell As String
         Dim lpos As Integer
@@ -120,11 +120,11 @@ Public Class XlsImporter
                 sSheetData(33) = "0"
                 sSheetData(34) = "0"
                 'Col.2〜５（品名） の取得 （ただし、複数行をまとめて）
-                Dim cNum As Integer
+                Dim lLevel As Integer
                 lpos = -1  'Col.3の文字の最後の文字位置
-                For cNum = 0 To 3
-                    sSheetData(20 + cNum) = .Item(lRow, cNum + 1).Text
-                    If (Len(sSheetData(20 + cNum)) > 0) Then lpos = cNum
+                For lLevel = 0 To 3
+                    sSheetData(20 + lLevel) = .Item(lRow, lLevel + 1).Text
+                    If (Len(sSheetData(20 + lLevel)) > 0) Then lpos = lLevel
                 Next
                 'Col.6（数量 ＋ 出来高 ＋ 単位 の取得）（数量は上書き）
                 If (Len(.Item(lRow, 7).Text) <> 0) Then lpos = -1 ' 数量欄は 品名欄は別名欄 ＆ 数量なし ならば品名欄へセットする
@@ -200,13 +200,13 @@ Public Class XlsImporter
                         .AddData("ReportNo", 1)
                         .AddData("LineNo", lLnNo)
                         .AddData("PageNo", lPgNo)
-                        For lCol = genumCol.eMusi To 39
+                        For eCol = genumCol.eMusi To 39
                             ' The unit column is stored as read. Every other column is trimmed and
                             ' passed through DeleteDoubleSpace.
-                            If (lCol <> genumCol.eUnit) Then
-                                .AddData(gsColName(lCol), DeleteDoubleSpace(Trim(sSheetData(lCol))))
+                            If (eCol <> genumCol.eUnit) Then
+                                .AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sSheetData(eCol))))
                             Else
-                                .AddData(gsColName(lCol), sSheetData(lCol))
+                                .AddData(gsColName(eCol), sSheetData(eCol))
                             End If
                         Next
                         .AddUpdate()
@@ -251,7 +251,7 @@ Public Class XlsImporter
         Dim xlsSheet As XLSheet
         Dim lRow As Integer
         Dim lRows As Integer
-        Dim lCol As genumCol
+        Dim eCol As genumCol
         Dim sSheetData(40) As String
         Dim sCell As String
         Dim lPgNo, lLnNo As Integer
@@ -349,11 +349,11 @@ Public Class XlsImporter
                             .AddData("ReportNo", lRepNo)
                             .AddData("LineNo", 0)
                             .AddData("PageNo", lPgNo)
-                            For lCol = genumCol.eMusi To 39
-                                If (lCol <> genumCol.eUnit) Then
-                                    .AddData(gsColName(lCol), DeleteDoubleSpace(Trim(sSheetData(lCol))))
+                            For eCol = genumCol.eMusi To 39
+                                If (eCol <> genumCol.eUnit) Then
+                                    .AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sSheetData(eCol))))
                                 Else
-                                    .AddData(gsColName(lCol), sSheetData(lCol))
+                                    .AddData(gsColName(eCol), sSheetData(eCol))
                                 End If
                             Next
                             .AddUpdate()
@@ -424,11 +424,11 @@ Public Class XlsImporter
                         .AddData("ReportNo", lRepNo)
                         .AddData("LineNo", lLnNo)
                         .AddData("PageNo", lPgNo)
-                        For lCol = genumCol.eMusi To 39
-                            If (lCol <> genumCol.eUnit) Then
-                                .AddData(gsColName(lCol), DeleteDoubleSpace(Trim(sSheetData(lCol))))
+                        For eCol = genumCol.eMusi To 39
+                            If (eCol <> genumCol.eUnit) Then
+                                .AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sSheetData(eCol))))
                             Else
-                                .AddData(gsColName(lCol), sSheetData(lCol))
+                                .AddData(gsColName(eCol), sSheetData(eCol))
                             End If
                         Next
                         .AddUpdate()

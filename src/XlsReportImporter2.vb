@@ -102,14 +102,14 @@ Public Class XlsReportImporter2
     Private Function XlsToMdb2(ByRef xlsBook As C1.C1Excel.C1XLBook, ByVal sMsg1 As String, ByVal sMsg2 As String, ByVal lMsgStart As Long, ByVal lMsgEnd As Long) As Long
 
         On Error Resume Next
-        Dim sSheetName As String = ""
+        Dim sUserCode As String = ""
         Dim lRowCount As Long
         Dim lCurrentRow As Long
         Dim lPage As Long
         Dim lLine As Long
         Dim xlsSheet As C1.C1Excel.XLSheet
         Dim bEndKousyu As Boolean
-        Dim bEndDaika As Boolean
+        Dim bValUnitIsNull As Boolean
         Dim lUtiwakeNo, lDaikaNo As Long
         Dim lErr As Long
 
@@ -125,10 +125,9 @@ Public Class XlsReportImporter2
             ' lLine is shared by all three readers through ByRef. Statement and table headings
             ' reset it to 1, while heading pages keep counting.
             lLine = 1
-            lCurrentRow = 86
 
             bEndKousyu = False
-            bEndDaika = False
+            bValUnitIsNull = False
 
             ' Both counters start at 0, so the first statement and the first table each get
             ' ReportNo 1.
@@ -139,15 +138,15 @@ Public Class XlsReportImporter2
             ' are never read. The block at row 86 is page 1, row 129 is page 2, and so on. Row 2,
             ' column 2 of a block holds the heading.
             For lCurrentRow = 86 To lRowCount Step 43
-                ' sSheetName starts empty. XlsToMdbUtiwake and XlsToMdbDaika set it to the last
+                ' sUserCode starts empty. XlsToMdbUtiwake and XlsToMdbDaika set it to the last
                 ' heading they read, or to "END" when a statement closes. A page whose heading
                 ' cell is empty therefore continues the statement or table that came before it.
-                If ThatsNull(.Item(lCurrentRow + 2, 2).Text) Like "第*号内訳書" Or (.Item(lCurrentRow + 2, 2).Text = "" And sSheetName Like "第*号内訳書") Then
-                    lErr = XlsToMdbUtiwake(xlsSheet, lCurrentRow, lPage, lLine, lUtiwakeNo, sSheetName)
-                ElseIf .Item(lCurrentRow + 2, 2).Text Like "第*号代価表" Or (.Item(lCurrentRow + 2, 2).Text = "" And sSheetName Like "第*号代価表") Then
-                    ' bEndDaika is handed over as the empty-total flag of XlsToMdbDaika and kept
+                If ThatsNull(.Item(lCurrentRow + 2, 2).Text) Like "第*号内訳書" Or (.Item(lCurrentRow + 2, 2).Text = "" And sUserCode Like "第*号内訳書") Then
+                    lErr = XlsToMdbUtiwake(xlsSheet, lCurrentRow, lPage, lLine, lUtiwakeNo, sUserCode)
+                ElseIf .Item(lCurrentRow + 2, 2).Text Like "第*号代価表" Or (.Item(lCurrentRow + 2, 2).Text = "" And sUserCode Like "第*号代価表") Then
+                    ' bValUnitIsNull is handed over as the empty-total flag of XlsToMdbDaika and kept
                     ' here between pages.
-                    lErr = XlsToMdbDaika(xlsSheet, lCurrentRow, lPage, lLine, lDaikaNo, sSheetName, bEndDaika)
+                    lErr = XlsToMdbDaika(xlsSheet, lCurrentRow, lPage, lLine, lDaikaNo, sUserCode, bValUnitIsNull)
                 Else
                     ' 内訳見出し 
                     If Not bEndKousyu Then
