@@ -1,5 +1,4 @@
 Imports C1.C1Excel
-Imports EldeBex.LpXls2018.ModuleXls
 
 Public Class ExcelReportImporter2
 

@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 Imports System.IO
 Imports C1.Win.C1FlexGrid
-Imports C1.C1Excel
 Friend Class FormCheckMultipleBook
 	Inherits System.Windows.Forms.Form
 
@@ -22,27 +21,27 @@ Friend Class FormCheckMultipleBook
 		Dim sSQL As String
 		Dim iPageNo As Integer
 		Dim iBookStartPage As Integer
-		Dim iBookEndPage As Integer
+		Dim iBookStartLine As Integer
 		Dim i As Integer
 		Dim iStartLine As Integer
 		Dim lngRow As Integer
 		Dim bStartLine As Boolean
 		Dim iLastReportId As Integer
-		Dim sReportId As String = ""
-		Dim sSelectBook As String = ""
-		Dim iCount2() As Integer
+		Dim sDeselected As String = ""
+		Dim sUsedCodes As String = ""
+		Dim iBookCount() As Integer
 		Dim lngRowDocName As Integer
 		Dim sSplit() As String
 		Dim objRange As CellRange
 		Dim sUserCodeType As String
 		Dim bStartUserCode As Boolean
+		Dim iBookEndPage As Integer
 		Dim iBookEndLine As Integer
-		Dim iDelimiter As Integer
         Dim iLastUserCode As Integer = -1
         Dim addUserCodeList(1000) As Integer
 
-		_lbl_0.Text = "取り込む" & sDocumentName(0, 4) & "の選択："
-		_lbl_1.Text = "上表で選択した" & sDocumentName(0, 4) & "で使用している下位書類の選択： " & _
+		_lbl_0.Text = "取り込む" & sDocumentName(0, genumReport.eUtiwake) & "の選択："
+		_lbl_1.Text = "上表で選択した" & sDocumentName(0, genumReport.eUtiwake) & "で使用している下位書類の選択： " & _
 				"(赤字がなければ、すべて選択しても正常に取り込めます。)"
 		
 		Call InitGrid()
@@ -52,7 +51,7 @@ Friend Class FormCheckMultipleBook
 			
 			'記憶用に書式を複製
 			msDocumentName = sDocumentName.Clone
-			ReDim iCount2(UBound(sDocumentName, 2))
+			ReDim iBookCount(UBound(sDocumentName, 2))
 			
 			sSQL = "SELECT * FROM PdfStreamHead " & _
 					"WHERE PageNo>=0 " & _
@@ -79,7 +78,7 @@ Friend Class FormCheckMultipleBook
 						If dtHead.Rows(lngRow).Item("ReportId") <> iLastReportId Then bStartLine = True
 
 						Select Case ThatsNullNum(dtHead.Rows(lngRow).Item("BodyDelimiter"))
-							Case 1
+							Case glBODYDELIMITER_HEADTOP
 								'書類開始
 								bStartLine = True
 								' Slot 0 holding 0 counts as empty. The first start page fills
@@ -93,7 +92,7 @@ Friend Class FormCheckMultipleBook
 									addUserCodeList(addUserCodeIndex) = iPageNo
 								End If
 
-							Case 2
+							Case glBODYDELIMITER_HEADEND
 								'書類終了
 								bStartUserCode = True
 						End Select
@@ -118,33 +117,33 @@ Friend Class FormCheckMultipleBook
 								' Numbers the books of each ReportId, shown as "n つ目". ReportId
 								' must lie within the bounds of the second dimension of
 								' sDocumentName.
-								iCount2(iLastReportId) = iCount2(iLastReportId) + 1
+								iBookCount(iLastReportId) = iBookCount(iLastReportId) + 1
 								' The group row is inserted at the position saved when the group
 								' began. This puts it above the sub-document rows that were
 								' appended in the meantime.
 								.AddItem("", lngRowDocName)
 								If iBookStartPage < 1000 Then
-									' iBookEndLine holds the page of the last row read, not a
-									' line. Example: start 3 and last 7 give "P.3 ～ P.7"; start
-									' 1005 and last 1009 give "P.5 ～ P.9".
+									' iBookEndPage holds the page of the last row read. Example:
+									' start 3 and last 7 give "P.3 ～ P.7"; start 1005 and last
+									' 1009 give "P.5 ～ P.9".
 									.Item(lngRowDocName, 1) = "P." & iBookStartPage & _
-											IIf(iBookStartPage = iBookEndLine, _
-												"", " ～ P." & iBookEndLine)
+											IIf(iBookStartPage = iBookEndPage, _
+												"", " ～ P." & iBookEndPage)
 								Else
 									.Item(lngRowDocName, 1) = "P." & iBookStartPage - 1000 & _
-											IIf(iBookStartPage = iBookEndLine, _
-												"", " ～ P." & iBookEndLine - 1000)
+											IIf(iBookStartPage = iBookEndPage, _
+												"", " ～ P." & iBookEndPage - 1000)
 								End If
 
 								.Item(lngRowDocName, 2) = sDocumentName(0, iLastReportId) & _
-										" - " & iCount2(iLastReportId) & "つ目"
+										" - " & iBookCount(iLastReportId) & "つ目"
 								.Item(lngRowDocName, 3) = ""
-								.Item(lngRowDocName, 4) = sSelectBook
+								.Item(lngRowDocName, 4) = sUsedCodes
 								.Item(lngRowDocName, 6) = iLastReportId 'ReportId
 								.Item(lngRowDocName, 7) = "" 'UserCode
 								.Item(lngRowDocName, 8) = iBookStartPage 'PageNo
 								.Item(lngRowDocName, 9) = iStartLine 'Lineno
-								sSelectBook = ""
+								sUsedCodes = ""
 
 								.Rows(lngRowDocName).UserData = ThatsNull(iLastReportId)
 								SetGridBackColorOLE(gridLower, lngRowDocName, 0, lngRowDocName, 3, 16699859)
@@ -196,7 +195,7 @@ Friend Class FormCheckMultipleBook
 								' Lines other than the head line list the codes they use. The list
 								' goes to column 4 of the group row and of the last sub-document
 								' row.
-								sSelectBook = sSelectBook & dtHead.Rows(lngRow).Item("UserCodeType") & "-" & _
+								sUsedCodes = sUsedCodes & dtHead.Rows(lngRow).Item("UserCodeType") & "-" & _
 										dtHead.Rows(lngRow).Item("UserCode") & "|"
 								If .Rows(.Rows.Count - 1).IsNode Then
 									If .Rows(.Rows.Count - 1).Node.Level = 1 Then
@@ -206,34 +205,34 @@ Friend Class FormCheckMultipleBook
 								End If
 							End If
 						End If
-						iBookEndLine = iPageNo
+						iBookEndPage = iPageNo
 					Next
 
 					' Writes the last open group. Keep this block in step with the one inside the
 					' loop.
 					If iBookStartPage > 0 Then
 						.AddItem("", lngRowDocName)
-						iCount2(iLastReportId) = iCount2(iLastReportId) + 1
+						iBookCount(iLastReportId) = iBookCount(iLastReportId) + 1
 						If iBookStartPage < 1000 Then
 							.Item(lngRowDocName, 1) = "P." & iBookStartPage & _
-									IIf(iBookStartPage = iBookEndLine, _
-										"", " ～ P." & iBookEndLine)
+									IIf(iBookStartPage = iBookEndPage, _
+										"", " ～ P." & iBookEndPage)
 						Else
 							.Item(lngRowDocName, 1) = "P." & iBookStartPage - 1000 & _
-									IIf(iBookStartPage = iBookEndLine, _
-										"", " ～ P." & iBookEndLine - 1000)
+									IIf(iBookStartPage = iBookEndPage, _
+										"", " ～ P." & iBookEndPage - 1000)
 						End If
 						.Item(lngRowDocName, 2) = sDocumentName(0, iLastReportId) & _
-								" - " & iCount2(iLastReportId) & "つ目"
+								" - " & iBookCount(iLastReportId) & "つ目"
 						.Item(lngRowDocName, 3) = ""
-						.Item(lngRowDocName, 4) = sSelectBook
+						.Item(lngRowDocName, 4) = sUsedCodes
 						.Item(lngRowDocName, 6) = iLastReportId 'ReportId
 						.Item(lngRowDocName, 7) = "" 'UserCode
 						.Item(lngRowDocName, 8) = iBookStartPage 'PageNo
 
 						.Item(lngRowDocName, 9) = iStartLine 'LineNo
 
-						sSelectBook = ""
+						sUsedCodes = ""
 						.Rows(lngRowDocName).UserData = ThatsNull(iLastReportId)
 
 						SetGridBackColorOLE(gridLower, lngRowDocName, 0, lngRowDocName, 3, 16699859)
@@ -261,14 +260,14 @@ Friend Class FormCheckMultipleBook
 			
 			' Moves the group rows of ReportId 4 to gridHead. The search restarts from the top
 			' after each removal. Only cell values are copied, not UserData, node level or colors.
-			lngRow = FindRowUserData(gridLower, "4", 0, True, True, False)
+			lngRow = FindRowUserData(gridLower, CStr(genumReport.eUtiwake), 0, True, True, False)
 			Do While lngRow > -1
 				gridHead.Rows.Count = gridHead.Rows.Count + 1
 				For i = 0 To .Cols.Count - 1
 					gridHead.Item(gridHead.Rows.Count - 1, i) = .Item(lngRow, i)
 				Next 
 				.RemoveItem(lngRow)
-				lngRow = FindRowUserData(gridLower, "4", 0, True, True, False)
+				lngRow = FindRowUserData(gridLower, CStr(genumReport.eUtiwake), 0, True, True, False)
 			Loop 
 			
 			' Checkboxes are set only when there are at least two data rows. Rows in gridLower
@@ -276,14 +275,12 @@ Friend Class FormCheckMultipleBook
 			If .Rows.Count - 1 > .Rows.Fixed Then
 				objRange = .GetCellRange(.Rows.Fixed, 0, .Rows.Count - 1, 0)
 				objRange.Checkbox = CheckEnum.Checked 'C1
-                objRange = .GetCellRange(.Rows.Fixed, 0, .Rows.Count - 1, 0)
                 objRange.StyleNew.ImageAlign = ImageAlignEnum.CenterCenter
             End If
 			
 			If gridHead.Rows.Count - 1 > gridHead.Rows.Fixed Then
 				objRange = gridHead.GetCellRange(gridHead.Rows.Fixed, 0, gridHead.Rows.Count - 1, 0)
 				objRange.Checkbox = CheckEnum.Unchecked 'C1
-                objRange = gridHead.GetCellRange(gridHead.Rows.Fixed, 0, gridHead.Rows.Count - 1, 0)
                 objRange.StyleNew.ImageAlign = ImageAlignEnum.CenterCenter
             End If
 			
@@ -305,21 +302,21 @@ Friend Class FormCheckMultipleBook
 				For i = .Rows.Fixed To .Rows.Count - 1
 					If .GetCellCheck(i, 0) = CheckEnum.Unchecked Then
 						iBookStartPage = ThatsNullNum(.Item(i, 8))
-						iBookEndPage = ThatsNullNum(.Item(i, 9))
+						iBookStartLine = ThatsNullNum(.Item(i, 9))
 						If i + 1 <= .Rows.Count - 1 Then
 							If ThatsNullNum(.Item(i + 1, 9)) - 1 < 1 Then
-								iBookEndLine = ThatsNullNum(.Item(i + 1, 8)) - 1
-								iDelimiter = 10000
+								iBookEndPage = ThatsNullNum(.Item(i + 1, 8)) - 1
+								iBookEndLine = 10000
 							Else
-								iBookEndLine = ThatsNullNum(.Item(i + 1, 8))
-								iDelimiter = ThatsNullNum(.Item(i + 1, 9)) - 1
+								iBookEndPage = ThatsNullNum(.Item(i + 1, 8))
+								iBookEndLine = ThatsNullNum(.Item(i + 1, 9)) - 1
 							End If
 						Else
-							iBookEndLine = 9999
-							iDelimiter = 10000
+							iBookEndPage = 9999
+							iBookEndLine = 10000
 						End If
 						
-						sReportId = sReportId & ",4;" & iBookStartPage & "." & iBookEndPage & ";" & iBookEndLine & "." & iDelimiter
+						sDeselected = sDeselected & "," & genumReport.eUtiwake & ";" & iBookStartPage & "." & iBookStartLine & ";" & iBookEndPage & "." & iBookEndLine
 					End If
 				Next
 			End With
@@ -329,20 +326,17 @@ Friend Class FormCheckMultipleBook
 					If ThatsNullNum(.Item(i, 7)) > 0 Then
 						If .GetCellCheck(i, 0) = CheckEnum.Unchecked Then
 							' Each unchecked sub-document adds ",ReportId;UserCode;PageNo".
-							sReportId = sReportId & "," & .Item(i, 6) & ";" & .Item(i, 7) & ";" & .Item(i, 8)
+							sDeselected = sDeselected & "," & .Item(i, 6) & ";" & .Item(i, 7) & ";" & .Item(i, 8)
 						End If
 					End If
 				Next
 			End With
 
 			' Drops the leading comma.
-			If Len(sReportId) > 0 Then sReportId = Mid(sReportId, 2)
+			If Len(sDeselected) > 0 Then sDeselected = Mid(sDeselected, 2)
 		End If
 
-        Return sReportId
-
-        If Err.Number Then Err.Clear()
-        Exit Function
+        Return sDeselected
     End Function
 
     '----------------------------------------------------------
@@ -424,15 +418,15 @@ Friend Class FormCheckMultipleBook
         ' including one opened earlier.
         Try
             'ウィンドウタイトルにこの文字列が含まれているものを検索する
-            Dim searchString As String = "Excel"
-            Dim customerName As String = Path.GetFileName(gsXlsFileNames(0))
+            Dim sSearch As String = "Excel"
+            Dim sFileName As String = Path.GetFileName(gsXlsFileNames(0))
 
             'すべてのプロセスを列挙する
             Dim p As Process
             For Each p In Process.GetProcesses()
                 'p.MainWindowTitleを取得
-                If p.MainWindowTitle.IndexOf(searchString) > -1 Then
-                    If p.MainWindowTitle.IndexOf(customerName) > -1 Then
+                If p.MainWindowTitle.IndexOf(sSearch) > -1 Then
+                    If p.MainWindowTitle.IndexOf(sFileName) > -1 Then
                         AppActivate(p.Id)
                     End If
                 End If
@@ -448,7 +442,7 @@ Friend Class FormCheckMultipleBook
     '    実行項目一覧のクリック時
 
     '----------------------------------------------------------
-    Private Sub grid_AfterEdit(eventSender As System.Object, eventArgs As C1.Win.C1FlexGrid.RowColEventArgs) Handles gridLower.AfterEdit
+    Private Sub gridLower_AfterEdit(eventSender As System.Object, eventArgs As C1.Win.C1FlexGrid.RowColEventArgs) Handles gridLower.AfterEdit
         On Error Resume Next
 
         Dim lngRow As Integer
@@ -473,8 +467,7 @@ Friend Class FormCheckMultipleBook
 
             Else
                 ' A sub-document row recomputes its book's state. The book becomes Checked or
-                ' Unchecked when all its sub-documents agree, and Grayed when they differ
-                ' (CheckEnum Checked is 1, Unchecked is 2).
+                ' Unchecked when all its sub-documents agree, and Grayed when they differ.
                 For i = eventArgs.Row - 1 To .Rows.Fixed Step -1
                     If .Rows(i).Node.Level = 0 Then
                         lngRow = i
@@ -488,12 +481,12 @@ Friend Class FormCheckMultipleBook
                             Select Case iCheck
                                 Case -1
                                     iCheck = .GetCellCheck(i, 0)
-                                Case 2
+                                Case CheckEnum.Unchecked
                                     If .GetCellCheck(i, 0) = CheckEnum.Checked Then
                                         iCheck = CheckEnum.Grayed
                                         Exit For
                                     End If
-                                Case 1
+                                Case CheckEnum.Checked
                                     If .GetCellCheck(i, 0) = CheckEnum.Unchecked Then
                                         iCheck = CheckEnum.Grayed
                                         Exit For
@@ -510,29 +503,29 @@ Friend Class FormCheckMultipleBook
 
         Call CheckError()
         ' Re-applies the rule that only column 0 is editable.
-        Call grid_RowColChange(gridLower, New System.EventArgs())
+        Call gridLower_RowColChange(gridLower, New System.EventArgs())
 
         If Err.Number Then Err.Clear()
         Exit Sub
     End Sub
 
-    Private Sub grid_Enter(sender As Object, e As EventArgs) Handles gridLower.Enter
+    Private Sub gridLower_Enter(sender As Object, e As EventArgs) Handles gridLower.Enter
 
         On Error Resume Next
 
-        Call grid_RowColChange(gridLower, New System.EventArgs())
+        Call gridLower_RowColChange(gridLower, New System.EventArgs())
 
         If Err.Number Then Err.Clear()
         Exit Sub
     End Sub
 
-    Private Sub grid_RowColChange(sender As Object, e As EventArgs) Handles gridLower.RowColChange
+    Private Sub gridLower_RowColChange(sender As Object, e As EventArgs) Handles gridLower.RowColChange
 
         On Error Resume Next
 
         With gridLower
             ' Only the checkbox column is editable; the other columns stay read-only.
-            .AllowEditing = IIf(.Col = 0, True, False)
+            .AllowEditing = (.Col = 0)
         End With
 
         If Err.Number Then Err.Clear()
@@ -564,7 +557,7 @@ Friend Class FormCheckMultipleBook
 
         On Error Resume Next
         With gridHead
-            .AllowEditing = IIf(.Col = 0, True, False)
+            .AllowEditing = (.Col = 0)
         End With
 
         If Err.Number Then Err.Clear()
@@ -608,7 +601,7 @@ Friend Class FormCheckMultipleBook
                             lngRow = FindRowUserData(gridLower, sTemp, lngRow, True, True, False)
                             If lngRow = -1 Then Exit Do
                             If lngRow = i Then
-                            ElseIf Not .GetCellCheck(lngRow, 0) = CheckEnum.Checked Then
+                            ElseIf .GetCellCheck(lngRow, 0) <> CheckEnum.Checked Then
                             Else
                                 Exit Do
                             End If
@@ -743,7 +736,7 @@ Friend Class FormCheckMultipleBook
                     If lngRow > -1 Then
                         objRange = gridLower.GetCellRange(lngRow, 0)
                         objRange.Checkbox = CheckEnum.Checked
-                        Call grid_AfterEdit(gridLower, New C1.Win.C1FlexGrid.RowColEventArgs(lngRow, 0))
+                        Call gridLower_AfterEdit(gridLower, New C1.Win.C1FlexGrid.RowColEventArgs(lngRow, 0))
                     End If
                 End If
             Next
@@ -762,7 +755,7 @@ Friend Class FormCheckMultipleBook
                     If lngRow > -1 Then
                         objRange = gridLower.GetCellRange(lngRow, 0)
                         objRange.Checkbox = CheckEnum.Unchecked
-                        Call grid_AfterEdit(gridLower, New C1.Win.C1FlexGrid.RowColEventArgs(lngRow, 0))
+                        Call gridLower_AfterEdit(gridLower, New C1.Win.C1FlexGrid.RowColEventArgs(lngRow, 0))
                     End If
                 End If
             Next

@@ -24,7 +24,7 @@ Friend Class FormDefOpen
         hlp.HelpNamespace = gsMLAppPath & "Help\Help.chm"
         hlp.SetHelpNavigator(Me, Windows.Forms.HelpNavigator.TopicId)
         hlp.SetShowHelp(Me, True)
-        hlp.SetHelpKeyword(Me, CStr(120))
+        hlp.SetHelpKeyword(Me, CStr(genumHelpContextID.IDH_TABXls))
         ' The designer gives cmdHelp DialogResult Cancel, which would close the picker on a
         ' click; without it the help is shown and the picker stays open.
         cmdHelp.DialogResult = System.Windows.Forms.DialogResult.None
@@ -41,18 +41,15 @@ Friend Class FormDefOpen
     End Sub
 
     Private Sub FormDefOpen_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        Dim Cancel As Boolean = eventArgs.Cancel
-        Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
         On Error Resume Next
         ' Closing from the title bar counts as Cancel. Mono reports a close by OK as UserClosing too.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
+        If eventArgs.CloseReason = System.Windows.Forms.CloseReason.UserClosing And Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
             mbCancel = True
             Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End If
-        eventArgs.Cancel = Cancel
     End Sub
     Private Sub InitForm()
-        Dim mCellRange As C1.Win.C1FlexGrid.CellRange
+        Dim objRange As C1.Win.C1FlexGrid.CellRange
 
         cmdOK.Enabled = False
 
@@ -65,8 +62,8 @@ Friend Class FormDefOpen
 
             Call SetGridAllColTextAlignFixed(.Cols, C1.Win.C1FlexGrid.TextAlignEnum.LeftCenter)
 
-            mCellRange = .GetCellRange(0, 0, 0, .Cols.Count - 1)
-            mCellRange.StyleNew.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter
+            objRange = .GetCellRange(0, 0, 0, .Cols.Count - 1)
+            objRange.StyleNew.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter
 
             ' The ID columns are shown only in staff mode.
             .Cols(0).Visible = gbStaffMode
@@ -87,8 +84,8 @@ Friend Class FormDefOpen
 
             Call SetGridAllColTextAlignFixed(.Cols, C1.Win.C1FlexGrid.TextAlignEnum.LeftCenter)
 
-            mCellRange = .GetCellRange(0, 0, 0, .Cols.Count - 1)
-            mCellRange.StyleNew.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter
+            objRange = .GetCellRange(0, 0, 0, .Cols.Count - 1)
+            objRange.StyleNew.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter
 
             .Cols(0).Visible = gbStaffMode
 
@@ -133,7 +130,6 @@ Friend Class FormDefOpen
             ' FindRow returns -1 when not found, and 0 is the header row, so both fall back to the
             ' first data row.
             If lstartrow <= 0 Then
-                ' 最終状態の書式フォルダを選択状態にしておく
                 .Row = .Rows.Fixed
             Else
                 ' 最終状態の書式フォルダを選択状態にしておく
@@ -172,7 +168,7 @@ Friend Class FormDefOpen
     Private Sub LoadFile(ByRef sFolderId As String)
         Dim indexDef As Integer
         Dim RowPos As Integer
-        Dim i As Integer
+        Dim lWidth As Integer
         On Error Resume Next
 
         With gridFile
@@ -181,15 +177,14 @@ Friend Class FormDefOpen
 
             RowPos = .Rows.Fixed
 
-            ' Rows run only to UBound - 1, so the last row of gsDefList is never listed. Columns
-            ' used: 1 folder ID, 3 file ID, 4 name, 5 description.
+            ' Rows run only to UBound - 1, so the last row of gsDefList is never listed.
             For indexDef = LBound(gsDefList, 1) To UBound(gsDefList, 1) - 1
 
-                If gsDefList(indexDef, 1) = sFolderId Then
+                If gsDefList(indexDef, genumDefListCol.eFolderId) = sFolderId Then
                     .Rows.Count = RowPos + 1
-                    .Item(RowPos, .Cols("FileId").Index) = CStr(gsDefList(indexDef, 3))
-                    .Item(RowPos, .Cols("FileName").Index) = CStr(gsDefList(indexDef, 4))
-                    .Item(RowPos, .Cols("FileNaiyou").Index) = CStr(gsDefList(indexDef, 5))
+                    .Item(RowPos, .Cols("FileId").Index) = gsDefList(indexDef, genumDefListCol.eFileId)
+                    .Item(RowPos, .Cols("FileName").Index) = gsDefList(indexDef, genumDefListCol.eFileName)
+                    .Item(RowPos, .Cols("FileNaiyou").Index) = gsDefList(indexDef, genumDefListCol.eFileNaiyou)
                     RowPos = RowPos + 1
                 End If
 
@@ -202,12 +197,12 @@ Friend Class FormDefOpen
             If .Rows.Count > .Rows.Fixed Then
                 .Row = .Rows.Fixed
                 ' The FileName width only grows, so it never drops below its width from InitForm.
-                i = .Cols("FileName").Width
+                lWidth = .Cols("FileName").Width
                 .AutoSizeCol(.Cols("FileName").Index)
-                If i < .Cols("FileName").Width Then
-                    i = .Cols("FileName").Width
+                If lWidth < .Cols("FileName").Width Then
+                    lWidth = .Cols("FileName").Width
                 End If
-                .Cols("FileName").Width = i
+                .Cols("FileName").Width = lWidth
                 ' OK is enabled only while the selected folder has at least one file.
                 cmdOK.Enabled = True
             Else
@@ -230,10 +225,10 @@ Friend Class FormDefOpen
 
                 ' Adds one row per distinct folder ID. The folder name comes from the first
                 ' gsDefList entry with that ID.
-                If .FindRow(gsDefList(indexDef, 1), 0, .Cols("FolderId").Index, True, True, False) = -1 Then
+                If .FindRow(gsDefList(indexDef, genumDefListCol.eFolderId), 0, .Cols("FolderId").Index, True, True, False) = -1 Then
                     .Rows.Count = .Rows.Count + 1
-                    .Item(.Rows.Count - 1, .Cols("FolderId").Index) = CStr(gsDefList(indexDef, 1))
-                    .Item(.Rows.Count - 1, .Cols("FolderName").Index) = CStr(gsDefList(indexDef, 2))
+                    .Item(.Rows.Count - 1, .Cols("FolderId").Index) = gsDefList(indexDef, genumDefListCol.eFolderId)
+                    .Item(.Rows.Count - 1, .Cols("FolderName").Index) = gsDefList(indexDef, genumDefListCol.eFolderName)
                     .SetCellImage(.Rows.Count - 1, 1, ils.Images("CloseFolder"))
                 End If
 
@@ -245,18 +240,18 @@ Friend Class FormDefOpen
         If Err.Number Then Err.Clear()
     End Sub
     Private Function InputErr() As Boolean
-        Dim gridflag As Boolean
+        Dim bErr As Boolean
 
-        gridflag = False
+        bErr = False
         With gridFolder
             ' True when either grid has no data row selected.
-            If .Row < .Rows.Fixed Or .Row >= .Rows.Count Then gridflag = True
+            If .Row < .Rows.Fixed Or .Row >= .Rows.Count Then bErr = True
         End With
         With gridFile
-            If .Row < .Rows.Fixed Or .Row >= .Rows.Count Then gridflag = True
+            If .Row < .Rows.Fixed Or .Row >= .Rows.Count Then bErr = True
         End With
 
-        InputErr = gridflag
+        InputErr = bErr
     End Function
     Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
         Dim sSect As String
@@ -346,37 +341,37 @@ End Sub
             MsgBox("ヘルプファイル(BookDef.chm)が見つかりません。", MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "確認メッセージ")
         Else
             Dim i As Integer
-            Dim j As String
-            Dim s As String = ""
-            Dim ss As String
+            Dim sChar As String
+            Dim sIds As String = ""
+            Dim sTopicId As String
 
             With gridFolder
                 If .Row >= .Rows.Fixed And .Row < .Rows.Count Then
-                    s = s & .Item(.Row, .Cols("FolderId").Index)
+                    sIds = sIds & .Item(.Row, .Cols("FolderId").Index)
                 End If
             End With
 
             With gridFile
                 If .Row >= .Rows.Fixed And .Row < .Rows.Count Then
-                    s = s & .Item(.Row, .Cols("FileId").Index)
+                    sIds = sIds & .Item(.Row, .Cols("FileId").Index)
                 End If
             End With
 
-            ss = ""
+            sTopicId = ""
 
             ' The help topic ID is the run of leading digits of folder ID plus file ID, e.g. "12"
             ' & "3A4" gives "123". It is empty when the first character is not a digit.
-            For i = 1 To Len(s)
-                j = Mid(s, i, 1)
-                Select Case j
+            For i = 1 To Len(sIds)
+                sChar = Mid(sIds, i, 1)
+                Select Case sChar
                     Case "0" To "9"
-                        ss = ss & j
+                        sTopicId = sTopicId & sChar
                     Case Else
                         Exit For
                 End Select
             Next
 
-            Call System.Windows.Forms.Help.ShowHelp(Me, gsMLAppPath & "Help\BookDef.chm", HelpNavigator.TopicId, CObj(ss))
+            Call System.Windows.Forms.Help.ShowHelp(Me, gsMLAppPath & "Help\BookDef.chm", HelpNavigator.TopicId, sTopicId)
         End If
 
         If Err.Number = 0 Then Exit Sub
@@ -389,9 +384,9 @@ End Sub
 
         For indexDef = 0 To UBound(gsDefList, 1)
 
-            ' Key format is folder ID, file ID, "_", column 4, "_", column 5, e.g. "01", "05",
+            ' Key format is folder ID, file ID, "_", file name, "_", description, e.g. "01", "05",
             ' "A", "B" gives "0105_A_B".
-            sPath = gsDefList(indexDef, 1) & gsDefList(indexDef, 3) & "_" & gsDefList(indexDef, 4) & "_" & gsDefList(indexDef, 5)
+            sPath = gsDefList(indexDef, genumDefListCol.eFolderId) & gsDefList(indexDef, genumDefListCol.eFileId) & "_" & gsDefList(indexDef, genumDefListCol.eFileName) & "_" & gsDefList(indexDef, genumDefListCol.eFileNaiyou)
 
             If sPath = sDefPath Then Exit For
 
@@ -399,7 +394,7 @@ End Sub
 
         ' A match on the last row and no match (loop ends at UBound + 1) both return "".
         If indexDef < UBound(gsDefList, 1) Then
-            GetDefID = gsDefList(indexDef, 1) & gsDefList(indexDef, 3)
+            GetDefID = gsDefList(indexDef, genumDefListCol.eFolderId) & gsDefList(indexDef, genumDefListCol.eFileId)
         Else
             GetDefID = ""
         End If

@@ -1,8 +1,3 @@
-Imports EldeBex.LpXls2018.ModuleProc
-Imports System
-Imports System.ComponentModel
-Imports System.Drawing
-Imports System.ComponentModel.Design
 Imports C1.Win.C1FlexGrid
 
 ''' <summary>

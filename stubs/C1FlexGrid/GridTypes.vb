@@ -21,7 +21,6 @@ Namespace C1.Win.C1FlexGrid
         RightTop = 6 : RightCenter = 7 : RightBottom = 8
     End Enum
     Public Enum TextEffectEnum : Flat = 0 : Raised = 1 : Inset = 2 : End Enum
-    ' Checked is 1 and Unchecked 2, as FormCheckMultipleBook's comments rely on.
     Public Enum CheckEnum : None = 0 : Checked = 1 : Unchecked = 2 : Grayed = 3 : End Enum
     <Flags()> Public Enum SortFlags : None = 0 : Ascending = 1 : Descending = 2 : End Enum
     Public Enum AllowMergingEnum : None = 0 : Free = 1 : End Enum
