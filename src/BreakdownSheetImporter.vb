@@ -20,10 +20,10 @@ Public Class BreakdownSheetImporter
 
     Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
         On Error Resume Next
-        sDocumentNames(0, 4) = "内訳表"
+        sDocumentNames(0, genumReport.eUtiwake) = "内訳表"
 
-        sDocumentNames(0, 6) = "代価表"
-        sDocumentNames(1, 6) = "第,号代価表"
+        sDocumentNames(0, genumReport.eDaika1) = "代価表"
+        sDocumentNames(1, genumReport.eDaika1) = "第,号代価表"
     End Sub
 
     Public Function XlsToMdbInitType() As Integer

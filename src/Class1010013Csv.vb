@@ -13,7 +13,7 @@ Public Class Class1010013Csv
 
         On Error Resume Next
 
-        sDocumentNames(0, 4) = "工事数量総括表"
+        sDocumentNames(0, genumReport.eUtiwake) = "工事数量総括表"
 
     End Sub
 

@@ -28,9 +28,9 @@ Public Class EstimateSheetImporter
 	Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
 		On Error Resume Next
 		
-		sDocumentNames(0, 4) = "内訳書"
-		sDocumentNames(0, 6) = "代価表"
-		sDocumentNames(1, 6) = "第,号代価表"
+		sDocumentNames(0, genumReport.eUtiwake) = "内訳書"
+		sDocumentNames(0, genumReport.eDaika1) = "代価表"
+		sDocumentNames(1, genumReport.eDaika1) = "第,号代価表"
 	
 	End Sub
 	
@@ -276,7 +276,7 @@ Public Class EstimateSheetImporter
             lRow = 0
             sDBDaika_hItemNo_old = ""
             '代価表No取得
-            lReportNo = gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & CStr(genumReport.eDaika1))
+            lReportNo = gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eDaika1)
             ' -1 means only the type header exists, so the first table gets number 1.
             If lReportNo = -1 Then lReportNo = 0
 

@@ -18,10 +18,10 @@ Public Class EstimateSheetImporter2
 
     Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
         On Error Resume Next
-        sDocumentNames(0, 4) = "工事費内訳表"
+        sDocumentNames(0, genumReport.eUtiwake) = "工事費内訳表"
 
-        sDocumentNames(0, 6) = "代価表"
-        sDocumentNames(1, 6) = "第,号代価表"
+        sDocumentNames(0, genumReport.eDaika1) = "代価表"
+        sDocumentNames(1, genumReport.eDaika1) = "第,号代価表"
     End Sub
 
     ''' <summary>

@@ -38,11 +38,11 @@ Public Class ExcelReportImporter
     Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
         On Error Resume Next
 
-        sDocumentNames(0, 4) = "経費計算書"
-        sDocumentNames(0, 6) = "内訳書"
-        sDocumentNames(1, 6) = "第,号内訳書"
-        sDocumentNames(0, 7) = "代価表"
-        sDocumentNames(1, 7) = "第,号代価表"
+        sDocumentNames(0, genumReport.eUtiwake) = "経費計算書"
+        sDocumentNames(0, genumReport.eDaika1) = "内訳書"
+        sDocumentNames(1, genumReport.eDaika1) = "第,号内訳書"
+        sDocumentNames(0, genumReport.eDaika2) = "代価表"
+        sDocumentNames(1, genumReport.eDaika2) = "第,号代価表"
     End Sub
 
     ''' <summary>

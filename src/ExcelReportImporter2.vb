@@ -32,11 +32,11 @@ Public Class ExcelReportImporter2
         ' The caller must size the array to bounds of at least (1, 6), because On Error Resume
         ' Next silently skips any write outside it. Columns 5 and 6 match the slot-34 codes the
         ' importers store.
-        sDocumentNames(0, 4) = "経費計算書"
-        sDocumentNames(0, 5) = "内訳書"
-        sDocumentNames(1, 5) = "第,号内訳書"
-        sDocumentNames(0, 6) = "単価表"
-        sDocumentNames(1, 6) = "第,号単価表"
+        sDocumentNames(0, genumReport.eUtiwake) = "経費計算書"
+        sDocumentNames(0, genumReport.eMeisai) = "内訳書"
+        sDocumentNames(1, genumReport.eMeisai) = "第,号内訳書"
+        sDocumentNames(0, genumReport.eDaika1) = "単価表"
+        sDocumentNames(1, genumReport.eDaika1) = "第,号単価表"
 
     End Sub
 

@@ -60,11 +60,11 @@ End Sub
 Public Sub GetDocumentNames(ByRef sDocumentNames As String(,))
     On Error Resume Next
 
-    sDocumentNames(0, 4) = "経費計算書"
-    sDocumentNames(0, 6) = "内訳書"
-    sDocumentNames(1, 6) = "第,号内訳書"
-    sDocumentNames(0, 7) = "代価表"
-    sDocumentNames(1, 7) = "第,号代価表"
+    sDocumentNames(0, genumReport.eUtiwake) = "経費計算書"
+    sDocumentNames(0, genumReport.eDaika1) = "内訳書"
+    sDocumentNames(1, genumReport.eDaika1) = "第,号内訳書"
+    sDocumentNames(0, genumReport.eDaika2) = "代価表"
+    sDocumentNames(1, genumReport.eDaika2) = "第,号代価表"
 End Sub
 
 '****************************************************************************
@@ -627,10 +627,9 @@ Private Function XlsToMdbDaika(ByRef xlsBook As C1.C1Excel.C1XLBook, ByRef sShee
         sBefore = ""
 
         ' ReportNo carries on from the highest unit-price report already stored, so several
-        ' unit-price sheets in one book are numbered one after another. The literal 7 in the query
-        ' has to match genumReport.eDaika2, which the inserts below use. If only the format record
+        ' unit-price sheets in one book are numbered one after another. If only the format record
         ' from XlsToMdbInitType is present, the maximum is -1 and numbering starts at 1.
-        lReportNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 7))
+        lReportNo = Convert.ToInt32(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eDaika2))
         If lReportNo = -1 Then
             lReportNo = 0
         End If

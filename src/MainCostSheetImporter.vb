@@ -18,7 +18,7 @@ Public Class MainCostSheetImporter
 
     Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
         On Error Resume Next
-        sDocumentNames(0, 4) = "本工事費表"
+        sDocumentNames(0, genumReport.eUtiwake) = "本工事費表"
     End Sub
 
     ''' <summary>

@@ -27,13 +27,13 @@ Public Class WorkbookMdbConverter
         '＋,＋号＋書類名の場合は、任意の数字が入る
 
         'ページ名　（未設定の場合は、標準ページを表示と解釈）
-        sDocumentNames(0, 4) = "経費計算書"
+        sDocumentNames(0, genumReport.eUtiwake) = "経費計算書"
         ' The caller must size the array to at least (1, 6); only rows 0 and 1 of columns 4 to 6
         ' are written.
-        sDocumentNames(0, 5) = "内訳書"
-        sDocumentNames(1, 5) = "第,号内訳書"
-        sDocumentNames(0, 6) = "単価表"
-        sDocumentNames(1, 6) = "第,号単価表"
+        sDocumentNames(0, genumReport.eMeisai) = "内訳書"
+        sDocumentNames(1, genumReport.eMeisai) = "第,号内訳書"
+        sDocumentNames(0, genumReport.eDaika1) = "単価表"
+        sDocumentNames(1, genumReport.eDaika1) = "第,号単価表"
 
     End Sub
 
@@ -306,7 +306,7 @@ Public Class WorkbookMdbConverter
 
             '内訳書のレポートナンバーをとっておく
             Dim lReportNo As Integer
-            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 5))
+            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eMeisai))
             ' MAX(ReportNo) can come back as -1 when the only rows for this report id are the
             ' format rows written by XlsToMdbInitType with ReportNo -1. Resetting to 0 makes the
             ' first new report number 1. Otherwise numbering continues from the highest ReportNo
@@ -496,7 +496,7 @@ Public Class WorkbookMdbConverter
 
             '単価表のレポートナンバーをとっておく
             Dim lReportNo As Integer
-            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & 6))
+            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eDaika1))
             If lReportNo = -1 Then
                 lReportNo = 0
             End If

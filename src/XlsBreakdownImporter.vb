@@ -23,9 +23,9 @@ Public Class XlsBreakdownImporter
 
     Public Sub GetDocumentNames(ByRef sDocumentNames(,) As String)
         On Error Resume Next
-        sDocumentNames(0, 4) = "工事数量総括表"
-        sDocumentNames(0, 6) = "単価表"
-        sDocumentNames(1, 6) = "施工第,号表"
+        sDocumentNames(0, genumReport.eUtiwake) = "工事数量総括表"
+        sDocumentNames(0, genumReport.eDaika1) = "単価表"
+        sDocumentNames(1, genumReport.eDaika1) = "施工第,号表"
     End Sub
 
     ''' <summary>

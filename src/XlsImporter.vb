@@ -22,9 +22,9 @@ Public Class XlsImporter
         On Error Resume Next
         ' The array is not resized here, so the caller must size it to at least (1, 6). With On
         ' Error Resume Next, a smaller array silently drops these assignments.
-        sDocumentNames(0, 4) = "工事内訳表"
-        sDocumentNames(0, 6) = "施工代価表"
-        sDocumentNames(1, 6) = "施工 第,号表"
+        sDocumentNames(0, genumReport.eUtiwake) = "工事内訳表"
+        sDocumentNames(0, genumReport.eDaika1) = "施工代価表"
+        sDocumentNames(1, genumReport.eDaika1) = "施工 第,号表"
     End Sub
 
     '-----------------------------------------------------------------------

@@ -19,26 +19,26 @@ Public Class XlsReportImporter
         ' separated by a comma.
         On Error Resume Next
         ' 内訳表
-        sDocumentNames(0, 4) = "内訳表"
+        sDocumentNames(0, genumReport.eUtiwake) = "内訳表"
         ' Ａ代価
-        sDocumentNames(0, 5) = "Ａ代価"
-        sDocumentNames(1, 5) = "Ａ,号"
+        sDocumentNames(0, genumReport.eMeisai) = "Ａ代価"
+        sDocumentNames(1, genumReport.eMeisai) = "Ａ,号"
         ' Ｂ代価
-        sDocumentNames(0, 6) = "Ｂ代価"
-        sDocumentNames(1, 6) = "Ｂ,号"
+        sDocumentNames(0, genumReport.eDaika1) = "Ｂ代価"
+        sDocumentNames(1, genumReport.eDaika1) = "Ｂ,号"
         ' Ｃ代価
-        sDocumentNames(0, 7) = "Ｃ代価"
-        sDocumentNames(1, 7) = "Ｃ,号"
+        sDocumentNames(0, genumReport.eDaika2) = "Ｃ代価"
+        sDocumentNames(1, genumReport.eDaika2) = "Ｃ,号"
         ' 特殊単価表
-        sDocumentNames(0, 8) = "特殊単価表"
-        sDocumentNames(1, 8) = "特,号"
+        sDocumentNames(0, genumReport.eDaika3) = "特殊単価表"
+        sDocumentNames(1, genumReport.eDaika3) = "特,号"
         ' 施工単価表
-        sDocumentNames(0, 9) = "施工単価表"
-        sDocumentNames(1, 9) = "単,号"
+        sDocumentNames(0, genumReport.eDaika4) = "施工単価表"
+        sDocumentNames(1, genumReport.eDaika4) = "単,号"
         ' 施工単価表
-        sDocumentNames(0, 10) = "施工単価表"
+        sDocumentNames(0, genumReport.eDaika5) = "施工単価表"
         ' Columns 9 and 10 share a document name and differ only by their code prefix.
-        sDocumentNames(1, 10) = "J,号"
+        sDocumentNames(1, genumReport.eDaika5) = "J,号"
     End Sub
     Function XlsToMdbInitType() As Integer
         On Error Resume Next
@@ -326,7 +326,7 @@ Public Class XlsReportImporter
             lRows = .Rows.Count
             ' ReportNo continues after rows already stored for this report type from earlier
             ' sheets.
-            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(genumReport.eMeisai).ToString))
+            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & genumReport.eMeisai))
             If lReportNo <= 0 Then
                 lReportNo = 1
             Else
@@ -492,7 +492,7 @@ Public Class XlsReportImporter
         XlsSheet = xlsBook.Sheets(sSheetName)
         With XlsSheet
             lRows = .Rows.Count
-            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & ThatsNullNum(eReport).ToString))
+            lReportNo = CInt(gclsDbWork.ExecuteScalarNum("SELECT MAX(ReportNo) FROM PdfStreamHead WHERE ReportId=" & eReport))
             If lReportNo <= 0 Then
                 lReportNo = 1
             Else

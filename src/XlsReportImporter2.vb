@@ -41,11 +41,11 @@ Public Class XlsReportImporter2
         ' The caller must size the array to at least (1, 6); with On Error Resume Next, writes
         ' outside it are skipped silently. Indexes 5 and 6 match the data types the readers store,
         ' and row 1 holds the numbered forms with a comma.
-        sDocumentNames(0, 4) = "本工事費内訳書"
-        sDocumentNames(0, 5) = "内訳書"
-        sDocumentNames(1, 5) = "第,号内訳書"
-        sDocumentNames(0, 6) = "代価表"
-        sDocumentNames(1, 6) = "第,号代価表"
+        sDocumentNames(0, genumReport.eUtiwake) = "本工事費内訳書"
+        sDocumentNames(0, genumReport.eMeisai) = "内訳書"
+        sDocumentNames(1, genumReport.eMeisai) = "第,号内訳書"
+        sDocumentNames(0, genumReport.eDaika1) = "代価表"
+        sDocumentNames(1, genumReport.eDaika1) = "第,号代価表"
     End Sub
 
 

@@ -55,11 +55,11 @@ Public Class XlsToMdbConverter
 
         ' The array must be at least 2 by 7. With On Error Resume Next, an out-of-range assignment
         ' is skipped silently.
-        sDocumentNames(0, 4) = "内訳表"
-        sDocumentNames(0, 5) = "明細書"
-        sDocumentNames(1, 5) = "明細 第,号表"
-        sDocumentNames(0, 6) = "代価表"
-        sDocumentNames(1, 6) = "施工 第,号表"
+        sDocumentNames(0, genumReport.eUtiwake) = "内訳表"
+        sDocumentNames(0, genumReport.eMeisai) = "明細書"
+        sDocumentNames(1, genumReport.eMeisai) = "明細 第,号表"
+        sDocumentNames(0, genumReport.eDaika1) = "代価表"
+        sDocumentNames(1, genumReport.eDaika1) = "施工 第,号表"
 
     End Sub
 

@@ -59,11 +59,11 @@ Public Class XlsWorkbookImporter
         On Error Resume Next
         ' The array must reach index (1, 6). Under On Error Resume Next, a smaller array just
         ' leaves these entries unset.
-        sDocumentNames(0, 4) = "内訳表"
-        sDocumentNames(0, 5) = "明細書"
-        sDocumentNames(1, 5) = "明細 第,号表"
-        sDocumentNames(0, 6) = "単価表"
-        sDocumentNames(1, 6) = "施工 第,号表"
+        sDocumentNames(0, genumReport.eUtiwake) = "内訳表"
+        sDocumentNames(0, genumReport.eMeisai) = "明細書"
+        sDocumentNames(1, genumReport.eMeisai) = "明細 第,号表"
+        sDocumentNames(0, genumReport.eDaika1) = "単価表"
+        sDocumentNames(1, genumReport.eDaika1) = "施工 第,号表"
 
 
     End Sub
