@@ -156,7 +156,7 @@ Public Class MainCostSheetImporter
 
                             ' Only the first written record gets BodyDelimiter = 1.
                             If bFirst Then
-                                gclsDbWork.AddData("BodyDelimiter", 1)
+                                gclsDbWork.AddData("BodyDelimiter", glBODYDELIMITER_HEADTOP)
                                 bFirst = False
                             End If
                             gclsDbWork.AddUpdate()

@@ -219,7 +219,7 @@ Public Class XlsBreakdownImporter
                             Next eColno
                             ' Only the first stored row is marked with BodyDelimiter.
                             If bFirstLine = True Then
-                                gclsDbWork.AddData("BodyDelimiter", 1)
+                                gclsDbWork.AddData("BodyDelimiter", glBODYDELIMITER_HEADTOP)
                                 bFirstLine = False
                             End If
                             gclsDbWork.AddUpdate()

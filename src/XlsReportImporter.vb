@@ -287,7 +287,7 @@ Public Class XlsReportImporter
                 Next
                 ' Only the first row written by each call is marked as the start of a body.
                 If bSetFirst = True Then
-                    gclsDbWork.AddData("BodyDelimiter", 1)
+                    gclsDbWork.AddData("BodyDelimiter", glBODYDELIMITER_HEADTOP)
                     bSetFirst = False
                 End If
                 gclsDbWork.AddUpdate()

@@ -156,7 +156,7 @@ Public Class XlsWorkbookImporter
         Dim lRowCnt As Integer
         Dim lPageNo As Integer
         Dim lLineNo As Integer
-        Dim sDaika1(40) As String
+        Dim sColData(40) As String
         Dim eCol As genumCol
         Dim lItemIdx As Integer
         Dim sText As String
@@ -212,17 +212,17 @@ Public Class XlsWorkbookImporter
                 If bData Then
                     ' The buffer is cleared for every row so nothing carries over. Columns 18, 19
                     ' and 27 to 34 default to "0" rather than empty.
-                    Call Array.Clear(sDaika1, 0, sDaika1.Length)
-                    sDaika1(18) = "0"
-                    sDaika1(19) = "0"
-                    sDaika1(27) = "0"
-                    sDaika1(28) = "0"
-                    sDaika1(29) = "0"
-                    sDaika1(30) = "0"
-                    sDaika1(31) = "0"
-                    sDaika1(32) = "0"
-                    sDaika1(33) = "0"
-                    sDaika1(34) = "0"
+                    Call Array.Clear(sColData, 0, sColData.Length)
+                    sColData(18) = "0"
+                    sColData(19) = "0"
+                    sColData(27) = "0"
+                    sColData(28) = "0"
+                    sColData(29) = "0"
+                    sColData(30) = "0"
+                    sColData(31) = "0"
+                    sColData(32) = "0"
+                    sColData(33) = "0"
+                    sColData(34) = "0"
 
                     sTextInLine = Split(.Item(lRowIdx, 0).Text, vbLf)
                     ' Padding to three lines keeps indexes 1 and 2 valid for one-line cells. The
@@ -235,32 +235,32 @@ Public Class XlsWorkbookImporter
                     ' column.
                     If (Left(sTextInLine(0), lItemMax + 2) = Space(lItemMax + 2)) Then
                         ' セル内第3行(工事区分)
-                        sDaika1(24) = Trim(sTextInLine(0))
+                        sColData(24) = Trim(sTextInLine(0))
                     ElseIf (Left(sTextInLine(0), lItemMax) = Space(lItemMax)) Then
                         ' セル内第2行(工種)
-                        sDaika1(23) = Trim(sTextInLine(0))
+                        sColData(23) = Trim(sTextInLine(0))
                     ElseIf (Left(sTextInLine(0), lItemMax - 2) = Space(lItemMax - 2)) Then
                         ' セル内第1行(種別)
-                        sDaika1(22) = Trim(sTextInLine(0))
+                        sColData(22) = Trim(sTextInLine(0))
                     ElseIf (Left(sTextInLine(0), lItemMax - 4) = Space(lItemMax - 4)) Then
                         ' セル内第0行(細別)
-                        sDaika1(21) = Trim(sTextInLine(0))
+                        sColData(21) = Trim(sTextInLine(0))
                     ElseIf (Left(sTextInLine(0), lItemMax - 6) = Space(lItemMax - 6)) Then
-                        sDaika1(20) = Trim(sTextInLine(0))
+                        sColData(20) = Trim(sTextInLine(0))
                     End If
 
                     ' 品目名称と規格をセット
                     sTextInLine(1) = Trim(sTextInLine(1))
                     sTextInLine(2) = Trim(sTextInLine(2))
                     If Len(sTextInLine(1)) + Len(sTextInLine(2)) > 0 Then
-                        sDaika1(25) = sTextInLine(1) & vbCrLf & sTextInLine(2)
+                        sColData(25) = sTextInLine(1) & vbCrLf & sTextInLine(2)
                     Else
-                        sDaika1(25) = ""
+                        sColData(25) = ""
                     End If
 
                     ' 単位、数量
-                    sDaika1(26) = .Item(lRowIdx, 2).Text
-                    sDaika1(27) = ThatsNullNum(.Item(lRowIdx, 1).Text)
+                    sColData(26) = .Item(lRowIdx, 2).Text
+                    sColData(27) = ThatsNullNum(.Item(lRowIdx, 1).Text)
 
                     ' 単価構成
                     sTextInLine = Split(.Item(lRowIdx, 5).Text, vbLf)
@@ -268,50 +268,50 @@ Public Class XlsWorkbookImporter
 
                     If sTextInLine(1) Like "明細　第*号表" Then
                         sItemInText = GetNumInText(sTextInLine(1))
-                        sDaika1(33) = sItemInText
-                        sDaika1(34) = "5"
+                        sColData(33) = sItemInText
+                        sColData(34) = "5"
                     ElseIf sTextInLine(1) Like "施工　第*号表" Then
                         sItemInText = Replace(sTextInLine(1), "-", "")
                         sItemInText = GetNumInText(sItemInText)
-                        sDaika1(33) = sItemInText
-                        sDaika1(34) = "6"
+                        sColData(33) = sItemInText
+                        sColData(34) = "6"
                     End If
-                    sDaika1(35) = sTextInLine(2)
+                    sColData(35) = sTextInLine(2)
 
                     ' テキストレベルをセット
-                    Select Case sDaika1(34)
+                    Select Case sColData(34)
                         Case "5", "6" ' 明細書式、施工
-                            If Len(sDaika1(24)) = 0 Then
+                            If Len(sColData(24)) = 0 Then
                                 For lItemIdx = 0 To 3
-                                    If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                        sDaika1(24) = sDaika1(20 + lItemIdx)
-                                        sDaika1(20 + lItemIdx) = ""
+                                    If Len(sColData(20 + lItemIdx)) > 0 Then
+                                        sColData(24) = sColData(20 + lItemIdx)
+                                        sColData(20 + lItemIdx) = ""
                                         Exit For
                                     End If
                                 Next
                             End If
                             lLevel = 4 ' Lv0
                         Case Else
-                            If Len(sDaika1(26)) > 0 Then ' 工種ありランクは本工種のみ
-                                If Len(sDaika1(24)) > 0 Then ' 工事区分あり
-                                    sDaika1(25) = Replace(sDaika1(25), vbCrLf, " ")
+                            If Len(sColData(26)) > 0 Then ' 工種ありランクは本工種のみ
+                                If Len(sColData(24)) > 0 Then ' 工事区分あり
+                                    sColData(25) = Replace(sColData(25), vbCrLf, " ")
                                 Else ' 工事区分なし
                                     ' コード最上段の内容を工事区分へセット
                                     For lItemIdx = 0 To 3
-                                        If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                            sDaika1(24) = sDaika1(20 + lItemIdx)
-                                            sDaika1(20 + lItemIdx) = ""
+                                        If Len(sColData(20 + lItemIdx)) > 0 Then
+                                            sColData(24) = sColData(20 + lItemIdx)
+                                            sColData(20 + lItemIdx) = ""
                                             Exit For
                                         End If
                                     Next
                                 End If
                                 lLevel = 4 ' Lv0
                             Else
-                                If Len(sDaika1(25)) > 0 Then ' 品名・規格あり
+                                If Len(sColData(25)) > 0 Then ' 品名・規格あり
                                     For lItemIdx = 0 To 3
-                                        If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                            sDaika1(20 + lItemIdx) = sDaika1(20 + lItemIdx) & " " & Replace(sDaika1(25), vbCrLf, " ")
-                                            sDaika1(25) = ""
+                                        If Len(sColData(20 + lItemIdx)) > 0 Then
+                                            sColData(20 + lItemIdx) = sColData(20 + lItemIdx) & " " & Replace(sColData(25), vbCrLf, " ")
+                                            sColData(25) = ""
                                             lLevel = lItemIdx
                                             Exit For
                                         End If
@@ -327,7 +327,7 @@ Public Class XlsWorkbookImporter
                         ' The For ends with lItemIdx 5 when columns 20 to 24 are all empty, and
                         ' such rows are not written.
                         For lItemIdx = 0 To 4
-                            If Len(sDaika1(20 + lItemIdx)) > 0 Then Exit For
+                            If Len(sColData(20 + lItemIdx)) > 0 Then Exit For
                         Next
 
                         If lItemIdx <= 4 Then
@@ -343,9 +343,9 @@ Public Class XlsWorkbookImporter
                             ' has its double spaces collapsed.
                             For eCol = genumCol.eMusi To 39
                                 If eCol = genumCol.eUnit Then
-                                    gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
+                                    gclsDbWork.AddData(gsColName(eCol), sColData(eCol))
                                 Else
-                                    gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
+                                    gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sColData(eCol))))
                                 End If
                             Next
                             ' BodyDelimiter goes on the first record written at the start and on
@@ -353,7 +353,7 @@ Public Class XlsWorkbookImporter
                             ' clears only when a record is actually written, so skipped rows do
                             ' not use up the mark.
                             If bBodyTop Then
-                                gclsDbWork.AddData("BodyDelimiter", 1)
+                                gclsDbWork.AddData("BodyDelimiter", glBODYDELIMITER_HEADTOP)
                                 bBodyTop = False
                             End If
                             gclsDbWork.AddUpdate()
@@ -415,14 +415,14 @@ Public Class XlsWorkbookImporter
         Dim lRowCnt As Integer
         Dim lPageNo As Integer
         Dim lLineNo As Integer
-        Dim sDaika1(40) As String
+        Dim sColData(40) As String
         Dim eCol As genumCol
         Dim lItemIdx As Integer
         Dim lReportNo As Integer
         Dim sKeisanKiji As String
         Dim sItemInText As String
         Dim sTextInLine() As String
-        Dim sDaika1InExcel As String
+        Dim sWork As String
         Dim lLevel As Integer
 
         With xlsSheet
@@ -454,49 +454,49 @@ Public Class XlsWorkbookImporter
                     ' プログレスメーター表示
                     gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowIdx / lRowCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
 
-                    Call Array.Clear(sDaika1, 0, sDaika1.Length)
-                    sDaika1(18) = "0"
-                    sDaika1(19) = "0"
-                    sDaika1(27) = "0"
-                    sDaika1(28) = "0"
-                    sDaika1(29) = "0"
-                    sDaika1(30) = "0"
-                    sDaika1(31) = "0"
-                    sDaika1(32) = "0"
-                    sDaika1(33) = "0"
-                    sDaika1(34) = "5" ' 明細書式
+                    Call Array.Clear(sColData, 0, sColData.Length)
+                    sColData(18) = "0"
+                    sColData(19) = "0"
+                    sColData(27) = "0"
+                    sColData(28) = "0"
+                    sColData(29) = "0"
+                    sColData(30) = "0"
+                    sColData(31) = "0"
+                    sColData(32) = "0"
+                    sColData(33) = "0"
+                    sColData(34) = "5" ' 明細書式
 
                     ' 必須項目が入っていないものは出力しないで次へ
                     If Len(Trim(xlsSheet.Item(lRowIdx, 2).Text)) = 0 Then Exit While
 
                     ' 名称, 数量, 単位をセット
                     ' 空白1文字を単一の空白にする
-                    sDaika1InExcel = DeleteDoubleSpace(Trim(xlsSheet.Item(lRowIdx, 2).Text))
+                    sWork = DeleteDoubleSpace(Trim(xlsSheet.Item(lRowIdx, 2).Text))
                     ' The heading reads "name quantity unit当り". The last token without 当り is the
                     ' unit, the one before it is the quantity, and all earlier tokens are rejoined
                     ' as the name. Example: "A B 10 m当り" gives name "A B", quantity "10" and unit
                     ' "m". At least two tokens are needed.
-                    sTextInLine = Split(sDaika1InExcel, " ")
-                    sDaika1InExcel = ""
+                    sTextInLine = Split(sWork, " ")
+                    sWork = ""
                     For lItemIdx = 0 To UBound(sTextInLine) - 2
-                        sDaika1InExcel = sDaika1InExcel & " " & sTextInLine(lItemIdx)
+                        sWork = sWork & " " & sTextInLine(lItemIdx)
                     Next
                     ' Mid from 2 drops the leading space the join adds.
-                    sDaika1(24) = Mid(sDaika1InExcel, 2)
-                    sDaika1(26) = Replace(sTextInLine(UBound(sTextInLine)), "当り", "")
-                    sDaika1(27) = ThatsNullNum(sTextInLine(UBound(sTextInLine) - 1))
+                    sColData(24) = Mid(sWork, 2)
+                    sColData(26) = Replace(sTextInLine(UBound(sTextInLine)), "当り", "")
+                    sColData(27) = ThatsNullNum(sTextInLine(UBound(sTextInLine) - 1))
 
                     ' 明細書番号, 行番号を取得
                     sTextInLine = Split(Trim(xlsSheet.Item(lRowIdx, 0).Text), vbLf)
-                    sDaika1InExcel = ""
+                    sWork = ""
                     If sTextInLine(0) Like "明細　第*号" Then
-                        sDaika1InExcel = GetNumInText(sTextInLine(0))
+                        sWork = GetNumInText(sTextInLine(0))
                     End If
-                    If IsNumeric(sDaika1InExcel) Then sDaika1(33) = sDaika1InExcel
+                    If IsNumeric(sWork) Then sColData(33) = sWork
 
                     ' 同一明細書の行であれば行番号を採番してテーブルへ追加
                     ' 違うなら行番号をリセット、明細書番号を採番してテーブルへ追加
-                    If sKeisanKiji = sDaika1(33) Then
+                    If sKeisanKiji = sColData(33) Then
                         lPageNo = lPageNo + 1
                     Else
                         lPageNo = lPageNo + 1
@@ -509,14 +509,14 @@ Public Class XlsWorkbookImporter
                         gclsDbWork.AddData("PageNo", lPageNo)
                         For eCol = genumCol.eMusi To 39
                             If eCol = genumCol.eUnit Then
-                                gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
+                                gclsDbWork.AddData(gsColName(eCol), sColData(eCol))
                             Else
-                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
+                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sColData(eCol))))
                             End If
                         Next
                         gclsDbWork.AddUpdate()
 
-                        sKeisanKiji = sDaika1(33)
+                        sKeisanKiji = sColData(33)
 
                     End If
                     ' This skips the three heading rows. The row three below is then read as a
@@ -524,17 +524,17 @@ Public Class XlsWorkbookImporter
                     lRowIdx = lRowIdx + 3
                 End If
 
-                Call Array.Clear(sDaika1, 0, sDaika1.Length)
-                sDaika1(18) = "0"
-                sDaika1(19) = "0"
-                sDaika1(27) = "0"
-                sDaika1(28) = "0"
-                sDaika1(29) = "0"
-                sDaika1(30) = "0"
-                sDaika1(31) = "0"
-                sDaika1(32) = "0"
-                sDaika1(33) = "0"
-                sDaika1(34) = "0"
+                Call Array.Clear(sColData, 0, sColData.Length)
+                sColData(18) = "0"
+                sColData(19) = "0"
+                sColData(27) = "0"
+                sColData(28) = "0"
+                sColData(29) = "0"
+                sColData(30) = "0"
+                sColData(31) = "0"
+                sColData(32) = "0"
+                sColData(33) = "0"
+                sColData(34) = "0"
 
                 '-------------------------
                 '2.コード欄第n行と直上の罫線から、名称を決定、セットする
@@ -547,34 +547,34 @@ Public Class XlsWorkbookImporter
                 ' 各行のデータの前後の空白を削除
                 If Left(sTextInLine(0), 9) = Space(9) Then
                     ' セル内第3行(工事区分)
-                    sDaika1(24) = Trim(sTextInLine(0))
+                    sColData(24) = Trim(sTextInLine(0))
                 ElseIf (Left(sTextInLine(0), 7) = Space(7)) Then
                     ' セル内第2行(工種)
-                    sDaika1(23) = Trim(sTextInLine(0))
+                    sColData(23) = Trim(sTextInLine(0))
                 ElseIf (Left(sTextInLine(0), 5) = Space(5)) Then
                     ' セル内第1行(種別)
-                    sDaika1(22) = Trim(sTextInLine(0))
+                    sColData(22) = Trim(sTextInLine(0))
                 ElseIf (Left(sTextInLine(0), 3) = Space(3)) Then
                     ' セル内第0行(細別)
-                    sDaika1(21) = Trim(sTextInLine(0))
+                    sColData(21) = Trim(sTextInLine(0))
 
                 ElseIf (Left(sTextInLine(0), 1) = Space(1)) Then
                     ' セル内第0行(細別)
-                    sDaika1(20) = Trim(sTextInLine(0))
+                    sColData(20) = Trim(sTextInLine(0))
                 End If
 
                 ' 品目名称と規格をセット
                 sTextInLine(1) = Trim(sTextInLine(1))
                 sTextInLine(2) = Trim(sTextInLine(2))
                 If Len(sTextInLine(1)) + Len(sTextInLine(2)) > 0 Then
-                    sDaika1(25) = sTextInLine(1) & vbCrLf & sTextInLine(2)
+                    sColData(25) = sTextInLine(1) & vbCrLf & sTextInLine(2)
                 Else
-                    sDaika1(25) = ""
+                    sColData(25) = ""
                 End If
 
                 ' 単位、数量
-                sDaika1(26) = xlsSheet.Item(lRowIdx, 2).Text
-                sDaika1(27) = ThatsNullNum(xlsSheet.Item(lRowIdx, 1).Text)
+                sColData(26) = xlsSheet.Item(lRowIdx, 2).Text
+                sColData(27) = ThatsNullNum(xlsSheet.Item(lRowIdx, 1).Text)
 
                 ' 単価構成
                 sTextInLine = Split(xlsSheet.Item(lRowIdx, 5).Text, vbLf)
@@ -582,50 +582,50 @@ Public Class XlsWorkbookImporter
 
                 If sTextInLine(1) Like "明細　第*号表" Then
                     sItemInText = GetNumInText(sTextInLine(1))
-                    sDaika1(33) = sItemInText
-                    sDaika1(34) = "5"
+                    sColData(33) = sItemInText
+                    sColData(34) = "5"
                 ElseIf sTextInLine(1) Like "施工　第*号表" Then
                     sItemInText = Replace(sTextInLine(1), "-", "")
                     sItemInText = GetNumInText(sItemInText)
-                    sDaika1(33) = sItemInText
-                    sDaika1(34) = "6"
+                    sColData(33) = sItemInText
+                    sColData(34) = "6"
                 End If
-                sDaika1(35) = sTextInLine(2)
+                sColData(35) = sTextInLine(2)
 
                 ' テキストレベルをセット
-                Select Case sDaika1(34)
+                Select Case sColData(34)
                     Case "5", "6" ' 明細書式、施工
-                        If Len(sDaika1(24)) = 0 Then
+                        If Len(sColData(24)) = 0 Then
                             For lItemIdx = 0 To 3
-                                If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                    sDaika1(24) = sDaika1(20 + lItemIdx)
-                                    sDaika1(20 + lItemIdx) = ""
+                                If Len(sColData(20 + lItemIdx)) > 0 Then
+                                    sColData(24) = sColData(20 + lItemIdx)
+                                    sColData(20 + lItemIdx) = ""
                                     Exit For
                                 End If
                             Next
                         End If
                         lLevel = 4 ' Lv0
                     Case Else
-                        If Len(sDaika1(26)) > 0 Then ' 工種ありランクは本工種のみ
-                            If Len(sDaika1(24)) > 0 Then ' 工事区分あり
-                                sDaika1(25) = Replace(sDaika1(25), vbCrLf, " ")
+                        If Len(sColData(26)) > 0 Then ' 工種ありランクは本工種のみ
+                            If Len(sColData(24)) > 0 Then ' 工事区分あり
+                                sColData(25) = Replace(sColData(25), vbCrLf, " ")
                             Else ' 工事区分なし
                                 ' コード最上段の内容を工事区分へセット
                                 For lItemIdx = 0 To 3
-                                    If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                        sDaika1(24) = sDaika1(20 + lItemIdx)
-                                        sDaika1(20 + lItemIdx) = ""
+                                    If Len(sColData(20 + lItemIdx)) > 0 Then
+                                        sColData(24) = sColData(20 + lItemIdx)
+                                        sColData(20 + lItemIdx) = ""
                                         Exit For
                                     End If
                                 Next
                             End If
                             lLevel = 4 ' Lv0
                         Else
-                            If Len(sDaika1(25)) > 0 Then ' 品名・規格あり
+                            If Len(sColData(25)) > 0 Then ' 品名・規格あり
                                 For lItemIdx = 0 To 3
-                                    If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                        sDaika1(20 + lItemIdx) = sDaika1(20 + lItemIdx) & " " & Replace(sDaika1(25), vbCrLf, " ")
-                                        sDaika1(25) = ""
+                                    If Len(sColData(20 + lItemIdx)) > 0 Then
+                                        sColData(20 + lItemIdx) = sColData(20 + lItemIdx) & " " & Replace(sColData(25), vbCrLf, " ")
+                                        sColData(25) = ""
                                         lLevel = lItemIdx
                                         Exit For
                                     End If
@@ -644,9 +644,9 @@ Public Class XlsWorkbookImporter
                     gclsDbWork.AddData("PageNo", lPageNo)
                     For eCol = genumCol.eMusi To 39
                         If eCol = genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
+                            gclsDbWork.AddData(gsColName(eCol), sColData(eCol))
                         Else
-                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sColData(eCol))))
                         End If
                     Next
                     gclsDbWork.AddUpdate()
@@ -696,14 +696,14 @@ Public Class XlsWorkbookImporter
         Dim lRowCnt As Integer
         Dim lPageNo As Integer
         Dim lLineNo As Integer
-        Dim sDaika1(40) As String
+        Dim sColData(40) As String
         Dim eCol As genumCol
         Dim lItemIdx As Integer
         Dim lReportNo As Integer
         Dim sKeisanKiji As String
         Dim sItemInText As String
         Dim sTextInLine() As String
-        Dim sDaika1InExcel As String
+        Dim sWork As String
         Dim lLevel As Integer
 
         With xlsSheet
@@ -754,24 +754,24 @@ Public Class XlsWorkbookImporter
                     ' プログレスメーター表示
                     gclsXls.ProgressSub(sMsg1, sMsg2, Int(lRowIdx / lRowCnt * (lMsgEnd - lMsgStart)) + lMsgStart)
 
-                    Call Array.Clear(sDaika1, 0, sDaika1.Length)
-                    sDaika1(18) = "0"
-                    sDaika1(19) = "0"
-                    sDaika1(27) = "0"
-                    sDaika1(28) = "0"
-                    sDaika1(29) = "0"
-                    sDaika1(30) = "0"
-                    sDaika1(31) = "0"
-                    sDaika1(32) = "0"
-                    sDaika1(33) = "0"
-                    sDaika1(34) = "6"
+                    Call Array.Clear(sColData, 0, sColData.Length)
+                    sColData(18) = "0"
+                    sColData(19) = "0"
+                    sColData(27) = "0"
+                    sColData(28) = "0"
+                    sColData(29) = "0"
+                    sColData(30) = "0"
+                    sColData(31) = "0"
+                    sColData(32) = "0"
+                    sColData(33) = "0"
+                    sColData(34) = "6"
 
-                    sDaika1(24) = Trim(xlsSheet.Item(lRowIdx, 2).Text)
+                    sColData(24) = Trim(xlsSheet.Item(lRowIdx, 2).Text)
 
                     ' 摘要
                     ' The description keeps its line breaks, which are turned from LF into the
                     ' CRLF used between name and spec elsewhere.
-                    sDaika1(25) = Replace(TrimMultiline(xlsSheet.Item(lRowIdx, 4).Text), vbLf, vbCrLf)
+                    sColData(25) = Replace(TrimMultiline(xlsSheet.Item(lRowIdx, 4).Text), vbLf, vbCrLf)
 
                     ' Column 6 holds "quantity unit当り". Padding to three tokens keeps index 1
                     ' valid when the unit is missing.
@@ -779,22 +779,22 @@ Public Class XlsWorkbookImporter
 
                     ReDim Preserve sTextInLine(2)
 
-                    sDaika1(26) = Replace(sTextInLine(1), "当り", "")
-                    sDaika1(27) = ThatsNullNum(sTextInLine(0))
+                    sColData(26) = Replace(sTextInLine(1), "当り", "")
+                    sColData(27) = ThatsNullNum(sTextInLine(0))
 
                     ' 施工番号, 行番号を取得
                     sTextInLine = Split(Trim(xlsSheet.Item(lRowIdx, 0).Text), vbLf)
-                    sDaika1InExcel = ""
+                    sWork = ""
                     If sTextInLine(0) Like "施工　第*号" Then
                         ' Hyphens are removed before the number is taken, the same as for
                         ' unit-price references.
-                        sDaika1InExcel = GetNumInText(Replace(sTextInLine(0), "-", ""))
+                        sWork = GetNumInText(Replace(sTextInLine(0), "-", ""))
                     End If
-                    If IsNumeric(sDaika1InExcel) Then sDaika1(33) = sDaika1InExcel
+                    If IsNumeric(sWork) Then sColData(33) = sWork
 
                     ' 同一明細書の行であれば行番号を採番してテーブルへ追加
                     ' 違うなら行番号をリセット、明細書番号を採番してテーブルへ追加
-                    If sKeisanKiji = sDaika1(33) Then
+                    If sKeisanKiji = sColData(33) Then
                         lPageNo = lPageNo + 1
                     Else
                         lPageNo = lPageNo + 1
@@ -808,31 +808,31 @@ Public Class XlsWorkbookImporter
                         gclsDbWork.AddData("PageNo", lPageNo)
                         For eCol = genumCol.eMusi To 39
                             If eCol = genumCol.eUnit Then
-                                gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
+                                gclsDbWork.AddData(gsColName(eCol), sColData(eCol))
                             Else
-                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
+                                gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sColData(eCol))))
                             End If
                         Next
                         gclsDbWork.AddUpdate()
 
-                        sKeisanKiji = sDaika1(33)
+                        sKeisanKiji = sColData(33)
 
                     End If
 
 
                     lRowIdx = lRowIdx + 3
                 End If
-                Call Array.Clear(sDaika1, 0, sDaika1.Length)
-                sDaika1(18) = "0"
-                sDaika1(19) = "0"
-                sDaika1(27) = "0"
-                sDaika1(28) = "0"
-                sDaika1(29) = "0"
-                sDaika1(30) = "0"
-                sDaika1(31) = "0"
-                sDaika1(32) = "0"
-                sDaika1(33) = "0"
-                sDaika1(34) = "0"
+                Call Array.Clear(sColData, 0, sColData.Length)
+                sColData(18) = "0"
+                sColData(19) = "0"
+                sColData(27) = "0"
+                sColData(28) = "0"
+                sColData(29) = "0"
+                sColData(30) = "0"
+                sColData(31) = "0"
+                sColData(32) = "0"
+                sColData(33) = "0"
+                sColData(34) = "0"
 
                 '-------------------------
                 '2.コード欄第n行と直上の罫線から、名称を決定、セットする
@@ -841,20 +841,20 @@ Public Class XlsWorkbookImporter
                 sTextInLine = Split(xlsSheet.Item(lRowIdx, 0).Text, vbLf)
                 ReDim Preserve sTextInLine(3)
 
-                sDaika1(24) = Trim(sTextInLine(1))
+                sColData(24) = Trim(sTextInLine(1))
 
                 ' 品目名称と規格をセット
                 sTextInLine(2) = Trim(sTextInLine(2))
                 sTextInLine(3) = Trim(sTextInLine(3))
                 If Len(sTextInLine(2)) + Len(sTextInLine(3)) > 0 Then
-                    sDaika1(25) = sTextInLine(2) & vbCrLf & sTextInLine(3)
+                    sColData(25) = sTextInLine(2) & vbCrLf & sTextInLine(3)
                 Else
-                    sDaika1(25) = ""
+                    sColData(25) = ""
                 End If
 
                 ' 単位、数量
-                sDaika1(26) = xlsSheet.Item(lRowIdx, 2).Text
-                sDaika1(27) = ThatsNullNum(xlsSheet.Item(lRowIdx, 1).Text)
+                sColData(26) = xlsSheet.Item(lRowIdx, 2).Text
+                sColData(27) = ThatsNullNum(xlsSheet.Item(lRowIdx, 1).Text)
 
                 ' 単価構成
                 sTextInLine = Split(xlsSheet.Item(lRowIdx, 5).Text, vbLf)
@@ -862,26 +862,26 @@ Public Class XlsWorkbookImporter
 
                 If sTextInLine(1) Like "明細　第*号表" Then
                     sItemInText = GetNumInText(sTextInLine(1))
-                    sDaika1(33) = sItemInText
-                    sDaika1(34) = "5"
+                    sColData(33) = sItemInText
+                    sColData(34) = "5"
                 ElseIf sTextInLine(1) Like "施工　第*号表" Then
                     sItemInText = Replace(sTextInLine(1), "-", "")
                     sItemInText = GetNumInText(sItemInText)
-                    sDaika1(33) = sItemInText
-                    sDaika1(34) = "6"
+                    sColData(33) = sItemInText
+                    sColData(34) = "6"
                 End If
-                sDaika1(35) = sTextInLine(2)
+                sColData(35) = sTextInLine(2)
 
                 ' テキストレベルをセット
-                Select Case sDaika1(34)
+                Select Case sColData(34)
 
                     Case "5", "6" ' 明細書式、施工
 
-                        If Len(sDaika1(24)) = 0 Then
+                        If Len(sColData(24)) = 0 Then
                             For lItemIdx = 0 To 3
-                                If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                    sDaika1(24) = sDaika1(20 + lItemIdx)
-                                    sDaika1(20 + lItemIdx) = ""
+                                If Len(sColData(20 + lItemIdx)) > 0 Then
+                                    sColData(24) = sColData(20 + lItemIdx)
+                                    sColData(20 + lItemIdx) = ""
                                     Exit For
                                 End If
                             Next
@@ -889,16 +889,16 @@ Public Class XlsWorkbookImporter
                         lLevel = 4 ' Lv0
 
                     Case Else
-                        If Len(sDaika1(26)) > 0 Then ' 工種ありランクは本工種のみ
+                        If Len(sColData(26)) > 0 Then ' 工種ありランクは本工種のみ
 
-                            If Len(sDaika1(24)) > 0 Then ' 工事区分あり
-                                sDaika1(25) = Replace(sDaika1(25), vbCrLf, " ")
+                            If Len(sColData(24)) > 0 Then ' 工事区分あり
+                                sColData(25) = Replace(sColData(25), vbCrLf, " ")
                             Else ' 工事区分なし
                                 ' コード最上段の内容を工事区分へセット
                                 For lItemIdx = 0 To 3
-                                    If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                        sDaika1(24) = sDaika1(20 + lItemIdx)
-                                        sDaika1(20 + lItemIdx) = ""
+                                    If Len(sColData(20 + lItemIdx)) > 0 Then
+                                        sColData(24) = sColData(20 + lItemIdx)
+                                        sColData(20 + lItemIdx) = ""
                                         Exit For
                                     End If
                                 Next
@@ -906,11 +906,11 @@ Public Class XlsWorkbookImporter
                             lLevel = 4 ' Lv0
 
                         Else
-                            If Len(sDaika1(25)) > 0 Then ' 品名・規格あり
+                            If Len(sColData(25)) > 0 Then ' 品名・規格あり
                                 For lItemIdx = 0 To 3
-                                    If Len(sDaika1(20 + lItemIdx)) > 0 Then
-                                        sDaika1(20 + lItemIdx) = sDaika1(20 + lItemIdx) & " " & Replace(sDaika1(25), vbCrLf, " ")
-                                        sDaika1(25) = ""
+                                    If Len(sColData(20 + lItemIdx)) > 0 Then
+                                        sColData(20 + lItemIdx) = sColData(20 + lItemIdx) & " " & Replace(sColData(25), vbCrLf, " ")
+                                        sColData(25) = ""
                                         lLevel = lItemIdx
                                         Exit For
                                     End If
@@ -928,9 +928,9 @@ Public Class XlsWorkbookImporter
                     gclsDbWork.AddData("PageNo", lPageNo)
                     For eCol = genumCol.eMusi To 39
                         If eCol = genumCol.eUnit Then
-                            gclsDbWork.AddData(gsColName(eCol), sDaika1(eCol))
+                            gclsDbWork.AddData(gsColName(eCol), sColData(eCol))
                         Else
-                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sDaika1(eCol))))
+                            gclsDbWork.AddData(gsColName(eCol), DeleteDoubleSpace(Trim(sColData(eCol))))
                         End If
                     Next
                     gclsDbWork.AddUpdate()
