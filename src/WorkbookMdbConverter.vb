@@ -242,7 +242,7 @@ Public Class WorkbookMdbConverter
 
                 ' The remark falls back to the cell one row up only when the common-number branch
                 ' left it empty.
-                If Not asData(35) <> "" Then
+                If asData(35) = "" Then
                     asData(35) = Trim(.Item(i + 2, 8).Text)     '備考１
                 End If
 
@@ -437,7 +437,7 @@ Public Class WorkbookMdbConverter
                     asData(35) = Trim(.Item(i + 3, 6).Text)
                 End If
 
-                If Not asData(35) <> "" Then
+                If asData(35) = "" Then
                     asData(35) = Trim(.Item(i + 2, 6).Text)     '備考 「内訳書」という文字が入る場合もある。
                 End If
 
@@ -626,7 +626,7 @@ Public Class WorkbookMdbConverter
                 End If
 
 
-                If Not asData(35) <> "" Then
+                If asData(35) = "" Then
                     asData(35) = Trim(.Item(i + 2, 6).Text)     '備考 「単価表」という文字が入る場合もある。
                 End If
 

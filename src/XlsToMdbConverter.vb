@@ -230,7 +230,7 @@ Public Class XlsToMdbConverter
                 ReDim Preserve sLeft(2)
 
                 ' The second line of the bookmark cell names a sub-table. A detail-table reference
-                ' gives level 5 and a construction-table reference gives level 6, with the table
+                ' gives user code type 5 and a construction-table reference type 6, with the table
                 ' number kept in eNo.
                 If sLeft(1) Like "明細　第*号表" Then
                     sTmp = GetNumInText(sLeft(1))
@@ -385,7 +385,7 @@ Public Class XlsToMdbConverter
 
         Dim sTmp As String
 
-        Dim lNo As Integer
+        Dim lReportNo As Integer
         Dim sItemNo As String
 
         Dim i As Integer
@@ -400,7 +400,7 @@ Public Class XlsToMdbConverter
             lLine = 1
             lRow = 0
             sItemNo = ""
-            lNo = 0
+            lReportNo = 0
 
             While lRow < lRowsCnt - 1
 
@@ -467,13 +467,13 @@ Public Class XlsToMdbConverter
                         lPage = lPage + 1
                     Else
                         lPage = lPage + 1
-                        lNo = lNo + 1
+                        lReportNo = lReportNo + 1
                         lLine = 1
 
                         gclsDbWork.AddNew("PdfStreamHead")
                         gclsDbWork.AddData("ReportId", genumReport.eMeisai)
 
-                        gclsDbWork.AddData("ReportNo", lNo)
+                        gclsDbWork.AddData("ReportNo", lReportNo)
                         gclsDbWork.AddData("LineNo", 0)
                         gclsDbWork.AddData("PageNo", lPage)
                         ' 各列のデータを編集
@@ -608,7 +608,7 @@ Public Class XlsToMdbConverter
                     gclsDbWork.AddNew("PdfStreamHead")
                     gclsDbWork.AddData("ReportId", genumReport.eMeisai)
 
-                    gclsDbWork.AddData("ReportNo", lNo)
+                    gclsDbWork.AddData("ReportNo", lReportNo)
                     gclsDbWork.AddData("LineNo", lLine)
                     gclsDbWork.AddData("PageNo", lPage)
 

@@ -419,7 +419,7 @@ Public Class XlsWorkbookImporter
         Dim eCol As genumCol
         Dim lItemIdx As Integer
         Dim lReportNo As Integer
-        Dim sKeisanKiji As String
+        Dim sOldNum As String
         Dim sItemInText As String
         Dim sTextInLine() As String
         Dim sWork As String
@@ -433,7 +433,7 @@ Public Class XlsWorkbookImporter
 
             ' 1.工種、種別、細別のレベル、名称を取り出し、対応するカラムへセット
             lRowIdx = 0
-            sKeisanKiji = ""
+            sOldNum = ""
             lReportNo = 0
             While lRowIdx < lRowCnt
 
@@ -496,7 +496,7 @@ Public Class XlsWorkbookImporter
 
                     ' 同一明細書の行であれば行番号を採番してテーブルへ追加
                     ' 違うなら行番号をリセット、明細書番号を採番してテーブルへ追加
-                    If sKeisanKiji = sColData(33) Then
+                    If sOldNum = sColData(33) Then
                         lPageNo = lPageNo + 1
                     Else
                         lPageNo = lPageNo + 1
@@ -516,7 +516,7 @@ Public Class XlsWorkbookImporter
                         Next
                         gclsDbWork.AddUpdate()
 
-                        sKeisanKiji = sColData(33)
+                        sOldNum = sColData(33)
 
                     End If
                     ' This skips the three heading rows. The row three below is then read as a
@@ -700,7 +700,7 @@ Public Class XlsWorkbookImporter
         Dim eCol As genumCol
         Dim lItemIdx As Integer
         Dim lReportNo As Integer
-        Dim sKeisanKiji As String
+        Dim sOldNum As String
         Dim sItemInText As String
         Dim sTextInLine() As String
         Dim sWork As String
@@ -714,7 +714,7 @@ Public Class XlsWorkbookImporter
 
             ' 1.工種、種別、細別のレベル、名称を取り出し、対応するカラムへセット
             lRowIdx = 0
-            sKeisanKiji = ""
+            sOldNum = ""
             lReportNo = 0
             While lRowIdx < lRowCnt
 
@@ -794,7 +794,7 @@ Public Class XlsWorkbookImporter
 
                     ' 同一明細書の行であれば行番号を採番してテーブルへ追加
                     ' 違うなら行番号をリセット、明細書番号を採番してテーブルへ追加
-                    If sKeisanKiji = sColData(33) Then
+                    If sOldNum = sColData(33) Then
                         lPageNo = lPageNo + 1
                     Else
                         lPageNo = lPageNo + 1
@@ -815,7 +815,7 @@ Public Class XlsWorkbookImporter
                         Next
                         gclsDbWork.AddUpdate()
 
-                        sKeisanKiji = sColData(33)
+                        sOldNum = sColData(33)
 
                     End If
 
